@@ -164,15 +164,4 @@ Partial Public Class PedidoSiteServer
         Next
     End Sub
 
-    ''' <summary>
-    ''' OLE DB ignores parameter names and binds by position, so the values must come in the same
-    ''' order as the ? marks in the SQL. Adding, removing or reordering a column means changing both
-    ''' together.
-    ''' </summary>
-    Private Sub AdicionarParametros(ByVal comando As OleDbCommand, ByVal ParamArray valores() As Object)
-        For Each valor As Object In valores
-            comando.Parameters.AddWithValue("?", valor)
-        Next
-    End Sub
-
 End Class

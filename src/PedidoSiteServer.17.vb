@@ -1,7 +1,6 @@
 Imports System
 Imports System.Web
 Imports System.Net.Mail
-Imports System.String
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Security.Cryptography

@@ -105,18 +105,18 @@ Partial Public Class PedidoSiteServer
         'modificando o status dos pedidos para processados que já marcamos como pagos no sistema acima
         MySql = " update pedidos set status= '5' ,statuspedido='02'" _
              & "  where  número=" & Numped
-        ConexaoWalleg = New OleDbConnection(connectionStringWalleg)
+        ConexaoGarmevio = New OleDbConnection(connectionStringGarmevio)
         cmd.CommandTimeout = 0
-        cmd = New OleDbCommand(MySql, ConexaoWalleg)
+        cmd = New OleDbCommand(MySql, ConexaoGarmevio)
         Try
-            If ConexaoWalleg.State = ConnectionState.Closed Then cmd.Connection.Open()
+            If ConexaoGarmevio.State = ConnectionState.Closed Then cmd.Connection.Open()
             cmd.CommandTimeout = 0
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Alteração do status do pedido no Walleg. " & Err.Description & vbCrLf
             MeuLog.log(Now & " - *** Ocorreram Erros Durante Alteração do status do pedido no Walleg. " & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
-            If ConexaoWalleg.State = ConnectionState.Open Then ConexaoWalleg.Close()
+            If ConexaoGarmevio.State = ConnectionState.Open Then ConexaoGarmevio.Close()
         End Try
         Dim Dias As Integer
         ' The key "dd" only decides whether "boleto" is read. A missing or non-numeric "dd" reads
@@ -155,12 +155,12 @@ Partial Public Class PedidoSiteServer
               & " where  estoque_codigo=?"
         mensagens.Text = mensagens.Text & Now & " - Verificando Falta de Estoque Walleg, Produto: " & Trim(CodPro) & vbCrLf
         MeuLog.log(Now & " - Verificando Falta de Estoque Walleg, Produto: " & Trim(CodPro), App_Path() & "Pedidositelog.dat")
-        ConexaoWalleg = New OleDbConnection(connectionStringWalleg)
-        cmd = New OleDbCommand(MySql, ConexaoWalleg)
+        ConexaoGarmevio = New OleDbConnection(connectionStringGarmevio)
+        cmd = New OleDbCommand(MySql, ConexaoGarmevio)
         ' OleDb binds parameters by position, so this value fills the single "?" in the query.
         cmd.Parameters.AddWithValue("?", Trim(CodPro))
         Try
-            If ConexaoWalleg.State = ConnectionState.Closed Then cmd.Connection.Open()
+            If ConexaoGarmevio.State = ConnectionState.Closed Then cmd.Connection.Open()
             cmd.CommandTimeout = 0
             MydrPro = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             If MydrPro.Read() Then
@@ -244,7 +244,7 @@ Partial Public Class PedidoSiteServer
         MySql = " select número, lançamento,statuspedido    from pedidos   " _
                & " where  lançamento=0  and StatusPedido='00' " _
                & " order by número"
-        Conexao = New OleDbConnection(connectionStringWalleg)
+        Conexao = New OleDbConnection(connectionStringGarmevio)
         cmd = New OleDbCommand(MySql, Conexao)
         Dim Numped As String, UltimoSinc As String
         Try

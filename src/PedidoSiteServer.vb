@@ -24,6 +24,7 @@ Partial Public Class PedidoSiteServer
     Public ConnectionStringCEST As String
     Public ConnectionStringImposto As String
     Public ConnectionstringLojComm As String
+    Public ConexaoLojComm As OleDbConnection
     Public MydrLojcomm As OleDbDataReader
     Public cmd2 As OleDbCommand
     Public cmd3 As OleDbCommand

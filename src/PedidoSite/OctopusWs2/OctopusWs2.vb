@@ -591,4 +591,212 @@ Namespace PedidoSite.OctopusWs2
         End Function
     End Class
     
+    Public Delegate Sub getOrderCompletedEventHandler(ByVal sender As Object, ByVal e As getOrderCompletedEventArgs)
+    
+    Public Class getOrderCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub getUnreadedOrdersCompletedEventHandler(ByVal sender As Object, ByVal e As getUnreadedOrdersCompletedEventArgs)
+    
+    Public Class getUnreadedOrdersCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub getOrdersByRefCompletedEventHandler(ByVal sender As Object, ByVal e As getOrdersByRefCompletedEventArgs)
+    
+    Public Class getOrdersByRefCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub getOrdersByDateCompletedEventHandler(ByVal sender As Object, ByVal e As getOrdersByDateCompletedEventArgs)
+    
+    Public Class getOrdersByDateCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub setPropertyCompletedEventHandler(ByVal sender As Object, ByVal e As setPropertyCompletedEventArgs)
+    
+    Public Class setPropertyCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub setStatusCompletedEventHandler(ByVal sender As Object, ByVal e As setStatusCompletedEventArgs)
+    
+    Public Class setStatusCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub setPaymentCompletedEventHandler(ByVal sender As Object, ByVal e As setPaymentCompletedEventArgs)
+    
+    Public Class setPaymentCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub sendMailCompletedEventHandler(ByVal sender As Object, ByVal e As sendMailCompletedEventArgs)
+    
+    Public Class sendMailCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub getStockCompletedEventHandler(ByVal sender As Object, ByVal e As getStockCompletedEventArgs)
+    
+    Public Class getStockCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub setStockCompletedEventHandler(ByVal sender As Object, ByVal e As setStockCompletedEventArgs)
+    
+    Public Class setStockCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub setStocksCompletedEventHandler(ByVal sender As Object, ByVal e As setStocksCompletedEventArgs)
+    
+    Public Class setStocksCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub getPriceCompletedEventHandler(ByVal sender As Object, ByVal e As getPriceCompletedEventArgs)
+    
+    Public Class getPriceCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub setPriceCompletedEventHandler(ByVal sender As Object, ByVal e As setPriceCompletedEventArgs)
+    
+    Public Class setPriceCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub setPricesCompletedEventHandler(ByVal sender As Object, ByVal e As setPricesCompletedEventArgs)
+    
+    Public Class setPricesCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub setPriceFullCompletedEventHandler(ByVal sender As Object, ByVal e As setPriceFullCompletedEventArgs)
+    
+    Public Class setPriceFullCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
+    Public Delegate Sub setPriceJsonCompletedEventHandler(ByVal sender As Object, ByVal e As setPriceJsonCompletedEventArgs)
+    
+    Public Class setPriceJsonCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+    End Class
+    
 End Namespace
