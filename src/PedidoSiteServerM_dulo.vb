@@ -49,20 +49,6 @@ Module PedidoSiteServerMódulo
     Public Function App_Path() As String
         Return AppDomain.CurrentDomain.BaseDirectory
     End Function
-    Declare Auto Function GetPrivateProfileString Lib "Kernel32" _
-Alias "GetPrivateProfileString" _
-(ByVal lpAppName As String, _
-ByVal lpKeyName As String, _
-ByVal lpDefault As String, _
- ByVal lpReturnedString As String, _
-ByVal nSize As Integer, _
-ByVal lpFileName As String) As Integer
-    Declare Auto Function WritePrivateProfileString Lib _
- "Kernel32" Alias "WritePrivateProfileString" _
- (ByVal lpAppName As String, _
-ByVal lpKeyName As String, _
-ByVal lpString As String, _
-ByVal lpFileName As String) As Integer
     ''' <summary>
     ''' Removes ', ´ and &amp;, for example "D'Ávila &amp; Cia" becomes "DÁvila  Cia".
     ''' </summary>
