@@ -1,4 +1,3 @@
-Imports System.Math
 Imports Model
 Imports BLL
 Imports System.Data.OleDb

@@ -134,7 +134,7 @@ Partial Public Class PedidoSiteServer
         End If
 
         ' Dir returns an empty string when the file does not exist.
-        If Not Dir(App_Path() & "\pedidosSiteimpLojcomm.exe") = "" Then
+        If Not Dir(App_Path() & "\PedidosSiteImpLojcomm.exe") = "" Then
 
             mensagens.Text = mensagens.Text & Now & " - Imprimindo Pedido: " & Trim(PedidoModel.número) & ". " & vbCrLf
             MeuLog.log(Now & " - Imprimindo Pedido: " & Trim(PedidoModel.número) & ". ", App_Path() & "Pedidositelog.dat")
@@ -157,7 +157,7 @@ Partial Public Class PedidoSiteServer
             Exit Sub
         End If
 
-        If Not Dir(App_Path() & "\pedidosSiteimpLojcomm.exe") = "" Then
+        If Not Dir(App_Path() & "\PedidosSiteImpLojcomm.exe") = "" Then
 
             mensagens.Text = mensagens.Text & Now & " - Imprimindo Pedido: " & Trim(PedidoModel.número) & ". " & vbCrLf
             MeuLog.log(Now & " - Imprimindo Pedido: " & Trim(PedidoModel.número) & ". ", App_Path() & "Pedidositelog.dat")
