@@ -345,8 +345,8 @@ Partial Public Class PedidoSiteServer
                 MySql = MySql & "Alteração ='" & Today & "',UltCompra ='" & Today & "',Email =?"
                 MySql = MySql & " where codigocliente = " & _ModelCliente.CodigoCliente
                 cmd = New OleDbCommand(MySql, ConexaoGarmevio)
-                cmd.Parameters.AddWithValue("?", UCase(_ModelCliente.RazaoSocial))
-                cmd.Parameters.AddWithValue("?", _ModelCliente.Email & "")
+                cmd.Parameters.AddWithValue("?", UCase(PedidoModel.ModelCliente.RazaoSocial))
+                cmd.Parameters.AddWithValue("?", PedidoModel.ModelCliente.Email & "")
                 cmd.Connection.Open()
                 cmd.CommandTimeout = 0
                 cmd.ExecuteNonQuery()

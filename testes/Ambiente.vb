@@ -1,4 +1,5 @@
 Imports System.Data
+Imports System.Drawing
 Imports System.IO
 Imports System.Net.Sockets
 Imports System.Text
@@ -98,6 +99,7 @@ End Class
 Public MustInherit Class Ambiente
 
     Public Shared ReadOnly Programa As String = AppDomain.CurrentDomain.BaseDirectory
+    Public Shared ReadOnly Impressoes As String = Path.Combine(Programa, "impressoes.txt")
     Protected ReadOnly Servidores As Servidores
     Protected ReadOnly Dados As String = NovaPasta()
 
@@ -109,7 +111,7 @@ Public MustInherit Class Ambiente
         For Each arquivo As String In Directory.GetFiles(servidores.PastaLoja)
             File.Delete(arquivo)
         Next
-        File.Delete(Path.Combine(Programa, "impressoes.txt"))
+        File.Delete(Impressoes)
         EscreverIni()
     End Sub
 
@@ -168,6 +170,13 @@ Public MustInherit Class Ambiente
         Return tabela
     End Function
 
+    ''' <summary>
+    ''' As linhas do resultado, cada uma com as colunas separadas por "|".
+    ''' </summary>
+    Protected Function Linhas(ByVal sql As String) As String()
+        Return Consultar(sql).Rows.Cast(Of DataRow)().Select(Function(l) String.Join("|", l.ItemArray)).ToArray()
+    End Function
+
     Protected Function Valor(ByVal sql As String) As Object
         Dim tabela As DataTable = Consultar(sql)
         Return If(tabela.Rows.Count = 0, Nothing, tabela.Rows(0)(0))
@@ -209,6 +218,24 @@ Public MustInherit Class Ambiente
             Application.DoEvents()
             Thread.Sleep(10)
         End While
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Espera o substituto da impressora registrar a linha (o Shell não espera o programa).
+    ''' </summary>
+    Protected Shared Function Impresso(ByVal linha As String) As Boolean
+        Return Esperar(Function() File.Exists(Impressoes) AndAlso File.ReadAllLines(Impressoes).Contains(linha))
+    End Function
+
+    Protected Shared Function MesmaImagem(ByVal esperada As Image, ByVal imagem As Image) As Boolean
+        Dim a As New Bitmap(esperada), b As New Bitmap(imagem)
+        If a.Size <> b.Size Then Return False
+        For x As Integer = 0 To a.Width - 1
+            For y As Integer = 0 To a.Height - 1
+                If a.GetPixel(x, y) <> b.GetPixel(x, y) Then Return False
+            Next
+        Next
         Return True
     End Function
 

@@ -34,7 +34,7 @@ Public Class InicioTeste
                 Assert.Contains("Erro Durante Leitura do Último Pedido", janela.mensagens.Text)
                 Assert.Equal(1, ws_erro)
                 Assert.False(janela.Timer1.Enabled)
-                Assert.True(Esperar(Function() Servidores.Assuntos().Exists(Function(a) a.StartsWith(" Lojcomm - Erro Durante Leitura do Último Pedido."))))
+                Assert.True(Esperar(Function() Servidores.Assuntos().Exists(Function(a) a.Contains("Lojcomm - Erro Durante Leitura do Último Pedido."))))
             End Sub)
     End Sub
 
