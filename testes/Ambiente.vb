@@ -22,18 +22,25 @@ Public Class Servidores
     Public Const PortaSmtp As Integer = 2526
     Public ReadOnly PastaLoja As String = Ambiente.NovaPasta()
     Public ReadOnly PastaEmails As String = Path.Combine(Ambiente.NovaPasta(), "caixa")
-    Private ReadOnly processos As New List(Of Process)
+    Private ReadOnly processos As New List(Of Object)
 
     Public Sub New()
         Dim loja As New Uri(PedidoSiteServer.My.MySettings.Default.PedidoSiteServer_Lojcomm_br_com_lojcomm_ws2_OctopusWs2)
-        processos.Add(Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Ambiente.Programa, "loja.exe") & """ " & loja.GetLeftPart(UriPartial.Authority) & "/ " & Token & " """ & PastaLoja & """") With {.UseShellExecute = False}))
-        processos.Add(Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:" & PortaSmtp & " -c aiosmtpd.handlers.Mailbox """ & PastaEmails & """") With {.UseShellExecute = False}))
+        Iniciar("mono", """" & Path.Combine(Ambiente.Programa, "loja.exe") & """ " & loja.GetLeftPart(UriPartial.Authority) & "/ " & Token & " """ & PastaLoja & """")
+        Iniciar("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:" & PortaSmtp & " -c aiosmtpd.handlers.Mailbox """ & PastaEmails & """")
         For Each porta As Integer In {loja.Port, PortaSmtp}
             Dim fim As Date = Now.AddSeconds(20)
             While Not Ouvindo(porta) AndAlso Now < fim
                 Thread.Sleep(100)
             End While
         Next
+    End Sub
+
+    Private Sub Iniciar(ByVal programa As String, ByVal argumentos As String)
+        ' O Process do System.dll: o programa declara o seu substituto (stubs/Process.vb) com o
+        ' mesmo nome, e os testes veem os dois.
+        Dim tipo As Type = GetType(ProcessStartInfo).Assembly.GetType("System.Diagnostics.Process")
+        processos.Add(tipo.GetMethod("Start", {GetType(ProcessStartInfo)}).Invoke(Nothing, {New ProcessStartInfo(programa, argumentos) With {.UseShellExecute = False}}))
     End Sub
 
     Private Shared Function Ouvindo(ByVal porta As Integer) As Boolean
@@ -79,7 +86,7 @@ Public Class Servidores
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each processo As Process In processos
+        For Each processo As Object In processos
             If Not processo.HasExited Then processo.Kill()
         Next
     End Sub
