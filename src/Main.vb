@@ -49,10 +49,10 @@ Partial Public Class PedidoSiteServer
                 cmd.ExecuteNonQuery()
                 mensagens.Text = mensagens.Text & Now & " - Pedido Excluído: " & PedidoLojComm.Text() & vbNewLine
                 MeuLog.log(Now & " - Pedido Excluído: " & PedidoLojComm.Text(), App_Path() & "Pedidositelog.dat")
+                MsgBox("Pedido Excluído.")
             Catch myerror As Exception
                 MsgBox("Erro Durante Exclusão Do Pedido. ")
             Finally
-                MsgBox("Pedido Excluído.")
                 ConexaoPedidos.Close()
             End Try
         End If
@@ -72,10 +72,10 @@ Partial Public Class PedidoSiteServer
             End If
             cmd.CommandTimeout = 0
             cmd.ExecuteNonQuery()
+            MsgBox("Número do Pedido, Atualizado.")
         Catch myerror As Exception
             MsgBox("Erro Durante Atualização do Status do Último Pedido.")
         Finally
-            MsgBox("Número do Pedido, Atualizado.")
             Conexao.Close()
 
         End Try
@@ -93,6 +93,8 @@ Partial Public Class PedidoSiteServer
             Else
                 MySql = " delete * from  pedidos where número = ?"
             End If
+        Else
+            Exit Sub
         End If
         ConexaoGarmevio = New OleDbConnection(connectionStringGarmevio)
         cmd = New OleDbCommand(MySql, ConexaoGarmevio)
@@ -109,10 +111,10 @@ Partial Public Class PedidoSiteServer
             cmd.ExecuteNonQuery()
             mensagens.Text = mensagens.Text & Now & " - Pedido Excluído: " & PedidoLojComm.Text() & vbNewLine
             MeuLog.log(Now & " - Pedido Excluído: " & PedidoLojComm.Text(), App_Path() & "Pedidositelog.dat")
+            MsgBox("Pedido Excluído.")
         Catch myerror As Exception
             MsgBox("Erro Durante Exclusão Do Pedido. ")
         Finally
-            MsgBox("Pedido Excluído.")
             ConexaoGarmevio.Close()
 
         End Try

@@ -248,14 +248,16 @@ Public MustInherit Class Ambiente
 
     ''' <summary>
     ''' Responde, como o operador, às próximas caixas de mensagem, uma de cada vez, clicando o botão
-    ''' com o texto dado ("Yes", "No", "OK").
+    ''' com o texto dado ("Yes", "No", "OK"). Devolve as respostas ainda não dadas; esvaziá-la
+    ''' encerra as respostas.
     ''' </summary>
-    Protected Shared Sub Responder(ByVal ParamArray botoes() As String)
+    Protected Shared Function Responder(ByVal ParamArray botoes() As String) As Queue(Of String)
         Dim fila As New Queue(Of String)(botoes)
         Dim respondida As Form = Nothing
         Dim relogio As New Windows.Forms.Timer With {.Interval = 50}
         AddHandler relogio.Tick,
             Sub()
+                If fila.Count = 0 Then relogio.Stop() : Exit Sub
                 For Each caixa As Form In Application.OpenForms
                     If caixa Is respondida OrElse TypeOf caixa Is Janela OrElse Not caixa.Visible Then Continue For
                     For Each botao As Button In caixa.Controls.OfType(Of Button)()
@@ -270,6 +272,7 @@ Public MustInherit Class Ambiente
                 Next
             End Sub
         relogio.Start()
-    End Sub
+        Return fila
+    End Function
 
 End Class

@@ -1,3 +1,4 @@
+Imports System.IO
 Imports Xunit
 
 Public Class JanelaTeste
@@ -71,9 +72,35 @@ Public Class JanelaTeste
                 Responder("Yes", "OK")
                 janela.ExcluirPedido.PerformClick()
                 Assert.Contains("Pedido Excluído: 3000", janela.mensagens.Text)
-            End Sub)
+                Assert.Equal({"3001|0"}, Linhas("select número, lançamento from pedidos"))
 
-        Assert.Equal({"3001|0"}, Linhas("select número, lançamento from pedidos"))
+                ' Com a caixa vazia não há pedido a excluir: nada roda e nada é avisado.
+                janela.PedidoLojComm.Text = ""
+                Dim respostas As Queue(Of String) = Responder("OK")
+                janela.ExcluirPedido.PerformClick()
+                Assert.Single(respostas)
+                respostas.Clear()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ComOBancoIndisponivelExcluirEAtualizarLojCommAvisamSoOErro()
+        NaJanela(
+            Sub(janela)
+                janela.Parar.PerformClick()
+                File.Move(Path.Combine(Dados, "emp01.mdb"), Path.Combine(Dados, "emp01.bak"))
+
+                Dim respostas As Queue(Of String) = Responder("OK", "OK")
+                janela.AtualizarLojComm.PerformClick()
+                Assert.Single(respostas)
+                respostas.Clear()
+
+                respostas = Responder("Yes", "OK", "OK")
+                janela.ExcluirPedido.PerformClick()
+                Assert.Single(respostas)
+                respostas.Clear()
+                Assert.DoesNotContain("Pedido Excluído", janela.mensagens.Text)
+            End Sub)
     End Sub
 
     <Fact>
