@@ -16,8 +16,8 @@ Partial Public Class PedidoSiteServer
             If ConexaoGarmevio.State = ConnectionState.Closed Then cmd.Connection.Open()
             ' Zero lets the query run with no time limit.
             cmd.CommandTimeout = 0
-            ' Closing this reader also closes ConexaoGarmevio, so the Close in Finally releases
-            ' both.
+            ' Closing this reader also closes its connection, so the Close in Finally releases
+            ' both, even after GravarPedidoGarmevio has put a new connection in ConexaoGarmevio.
             Me.MyDr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             ' Any existing row with this number counts as a duplicate: ws_erro is set to 1 and the
             ' order is not saved.
@@ -32,7 +32,7 @@ Partial Public Class PedidoSiteServer
             mensagens.Text += Now & " - Pedido: " & NúmeroDoPedido & "  " & Err.Description & vbCrLf
             MeuLog.log(Now & " - Pedido: " & NúmeroDoPedido & "  " & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
-            If ConexaoGarmevio.State = ConnectionState.Open Then MyDr.Close() : MyDr = Nothing
+            If MyDr IsNot Nothing Then MyDr.Close() : MyDr = Nothing
         End Try
     End Sub 'fim verificarpedidowalleg
 

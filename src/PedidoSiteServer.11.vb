@@ -129,9 +129,10 @@ Partial Public Class PedidoSiteServer
         For i As Integer = 1 To CInt(PedidoModel.Parcelas)
             ValorTotalParcelas = ValorTotalParcelas + ValorPrest
             ' When the running sum of rounded instalments passes the total, the instalment is cut
-            ' by the excess. Example: 6 × 16.67 = 100.02, so the sixth becomes 16.67 + 100 −
-            ' 100.02 = 16.65.
-            If ValorTotalParcelas > PedidoModel.TotalDoPedido Then
+            ' by the excess, and the last one takes what is left. Example: 6 × 16.67 = 100.02, so
+            ' the sixth becomes 16.67 + 100 − 100.02 = 16.65; 3 × 33.33 = 99.99 makes the third
+            ' 33.34.
+            If ValorTotalParcelas > PedidoModel.TotalDoPedido OrElse i = CInt(PedidoModel.Parcelas) Then
                 ValorPrest = ValorPrest + PedidoModel.TotalDoPedido - ValorTotalParcelas
             End If
             ' Due dates count whole days, not months: the first is Today + 30 and each next one is

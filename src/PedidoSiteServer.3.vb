@@ -11,6 +11,10 @@ Imports System.Net.Sockets
 Partial Public Class PedidoSiteServer
     Inherits System.Windows.Forms.Form
 
+    ' Set when the customer or a product of the order could not be written, so the order is read
+    ' again on the next tick.
+    Private PedidoComErro As Boolean
+
     Private Sub LerPróximoPedido() 'Lê próximo pedido não lido ainda... Guarda no Grid!
         If UCase(Trim(Fu_le_Meuini("Geral", "Manutencao", 3))) = "S" Then
             Parar.Enabled = True
@@ -76,6 +80,7 @@ Partial Public Class PedidoSiteServer
         log(Now & " - " & "Verificar Total de Itens (" & PedidoModel.número & ") ", App_Path() + "Pedidositelog.dat")
         VerificarTotalItens()
 
+        PedidoComErro = False
         log(Now & " - " & "Verificar Cliente (" & PedidoModel.ModelCliente.CgcCpf & ") ", App_Path() + "Pedidositelog.dat")
         Verificar_Cliente(PedidoModel.ModelCliente.CgcCpf)
 
@@ -83,6 +88,14 @@ Partial Public Class PedidoSiteServer
         Verificar_ProdutosSite(CInt(PedidoModel.número))
 
         Verificar_Produtos(CInt(PedidoModel.número))
+        If PedidoComErro Then
+            Cursor = Cursors.Default
+            Parar.Enabled = True
+            Pausar.Enabled = True
+            Timer1.Enabled = True
+            Timer2.Enabled = False
+            Exit Sub
+        End If
 
         If PedidoModel.Situação <> "CANCELADO" Then
             VerificarPedidoGarmevio(CInt(PedidoModel.número))
@@ -111,16 +124,17 @@ Partial Public Class PedidoSiteServer
         Conexao = New OleDbConnection(connectionStringGarmevio)
         cmd = New OleDbCommand(MySql, Conexao)
         Try
-            If ConexaoPedidos.State = ConnectionState.Closed Then cmd.Connection.Open()
+            If Conexao.State = ConnectionState.Closed Then cmd.Connection.Open()
             cmd.CommandTimeout = 0 'Sem timeout devido ao grande volume de registros
             cmd.ExecuteNonQuery()
+            log(Now & " - " & "Status do Último Pedido Lojcomm Atualizado: " & PedidoLojComm.Text, App_Path() + "Pedidositelog.dat")
+            mensagens.Text = mensagens.Text & Now & " - " & "Status do Último Pedido Lojcomm Atualizado: " & PedidoLojComm.Text & vbCrLf
         Catch ex As Exception
             log(Now & " - " & "Erro Durante Atualização do Status do Último Pedido Lojcomm: " & PedidoLojComm.Text & " " & Err.Description, App_Path() + "Pedidositelog.dat")
             mensagens.Text = mensagens.Text & Now & " - " & "Erro Durante Atualização do Status do Último Pedido Lojcomm: " & PedidoLojComm.Text & " " & Err.Description & vbCrLf
             EnviarEmail(" ", "Lojcomm - " & "Erro Durante Atualização do Status do Último Pedido Lojcomm: " & PedidoLojComm.Text & " " & Err.Description, " ", " ", MailPriority.High, "", "")
         Finally
-            log(Now & " - " & "Status do Último Pedido Lojcomm Atualizado: " & PedidoLojComm.Text, App_Path() + "Pedidositelog.dat")
-            mensagens.Text = mensagens.Text & Now & " - " & "Status do Último Pedido Lojcomm Atualizado: " & PedidoLojComm.Text & vbCrLf
+            If Conexao.State = ConnectionState.Open Then Conexao.Close()
         End Try
 
         mensagens.Text = mensagens.Text & Now & " - " & "Pedido Concluído - " & PedidoModel.número & vbCrLf
@@ -163,7 +177,7 @@ Partial Public Class PedidoSiteServer
                     cmd.CommandTimeout = 0 'Sem timeout devido ao grande volume de registros
                     MyDr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
                     If Not MyDr.Read Then
-
+                        MyDr.Close()
                         VerificarImpostoIBPT(Trim(PedidoModel.ModelItensDoPedido(X).NCM))
                         VerificarUltimoProduto()
                         PedidoModel.ModelItensDoPedido(X).CodBarras = PedidoModel.ModelItensDoPedido(X).produto
@@ -198,10 +212,12 @@ Partial Public Class PedidoSiteServer
 
                     Else
                         PedidoModel.ModelItensDoPedido(X).produto = CStr(MyDr.Item("estoque_codigo"))
+                        MyDr.Close()
                     End If
                 Catch ex As Exception
                     mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Leitura do Produto: " & PedidoModel.ModelItensDoPedido(X).CodBarras & ", do Pedido: " & PróximoPedido.Text & ". " & Err.Description & vbCrLf
                     log(Now & " - *** Ocorreram Erros Durante Leitura do Produto: " & PedidoModel.ModelItensDoPedido(X).CodBarras & ", do Pedido: " & PróximoPedido.Text & ". " & Err.Description, App_Path() + "Pedidositelog.dat")
+                    PedidoComErro = True
                 End Try
             Next
         Catch ex As Exception

@@ -58,6 +58,8 @@ Partial Public Class PedidoSiteServer
                 Catch ex As Exception
                     Me.mensagens.Text = Me.mensagens.Text & Now() & " - *** Ocorreram Erros Durante Leitura do ProdutoSite: " & PedidoModel.ModelItensDoPedido(i).CodBarras & ", do Pedido: " & Me.PróximoPedido.Text & ". " & Err.Description & vbCrLf
                     MeuLog.log(Now() & " - *** Ocorreram Erros Durante Leitura do ProdutoSite: " & PedidoModel.ModelItensDoPedido(i).CodBarras & ", do Pedido: " & Me.PróximoPedido.Text & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
+                Finally
+                    If MyDrProdutosSite IsNot Nothing Then MyDrProdutosSite.Close()
                 End Try
             Next
 
@@ -89,8 +91,9 @@ Partial Public Class PedidoSiteServer
                 Return " "
             Catch ex As Exception
                 MsgBox("Erro Verificando CEST. " & Err.Description)
+            Finally
+                If MyDr IsNot Nothing Then MyDr.Close()
             End Try
-            MyDr.Close()
         End If
 
     End Function
@@ -142,6 +145,7 @@ Partial Public Class PedidoSiteServer
         Catch ex As Exception
             Me.mensagens.Text = Me.mensagens.Text & Now() & " - *** Ocorreram Erros Durante Inclusão do Produto: " & Código & ", do Pedido: " & Me.PróximoPedido.Text & ". " & Err.Description & vbCrLf
             MeuLog.log(Now() & " - *** Ocorreram Erros Durante Inclusão do Produto: " & Código & ", do Pedido: " & Me.PróximoPedido.Text & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
+            PedidoComErro = True
 
         Finally
             ' This is in Finally, so this line is written whether or not the insert succeeded.
@@ -172,6 +176,7 @@ Partial Public Class PedidoSiteServer
 
                 cmd = New OleDbCommand(MySql, ConexaoImposto)
                 cmd.Parameters.AddWithValue("?", Trim(NCM))
+                MyDr = Nothing
                 Try
                     cmd.Connection.Open()
                     MyDr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
@@ -208,7 +213,7 @@ Partial Public Class PedidoSiteServer
                     Me.mensagens.Text = Me.mensagens.Text & Now & " - Erro Verificando Imposto IBPT, NCM " & NCM & " do Pedido: " & PedidoModel.número & " Erro: " & Err.Description & vbCrLf
                     MeuLog.log(Now & " - Erro Verificando Imposto IBPT, NCM " & NCM & " do Pedido: " & PedidoModel.número & " Erro: " & Err.Description, App_Path() & "Pedidositelog.dat")
                 End Try
-                MyDr.Close()
+                If MyDr IsNot Nothing Then MyDr.Close()
             Else
                 Me.mensagens.Text = Me.mensagens.Text & Now & " - Código NCM(Classificação Fiscal) Não Informado, Aliquota de Imposto Não Foi Atualizada.  NCM: " & NCM & " do Pedido: " & PedidoModel.número & vbCrLf
                 MeuLog.log(Now & " - Código NCM(Classificação Fiscal) Não Informado, Aliquota de Imposto Não Foi Atualizada. NCM: " & NCM & " do Pedido: " & PedidoModel.número, App_Path() & "Pedidositelog.dat")

@@ -16,7 +16,8 @@ Partial Public Class PedidoSiteServer
     ''' ws_CódigoCliente for the rest of the import. A new customer gets residential address codigo
     ''' 1, delivery address codigo 2 and phones codigo 1 and 2. The update branch finds its rows by
     ''' these same codes. Each step has its own Try, so a failed step is reported and the following
-    ''' steps still run.
+    ''' steps still run, but for the new customer's code: when it can't be read nothing is
+    ''' registered and PedidoComErro leaves the order for the next reading.
     ''' </summary>
     Private Sub Verificar_Cliente(ByVal CGCCpf As String)
         ' Each progress line goes both to the mensagens box and to Pedidositelog.dat.
@@ -70,8 +71,10 @@ Partial Public Class PedidoSiteServer
                 EnviarEmail(" ", "Mivirio - Erro Durante Leitura do Próximo Cliente, Pedido : " & PedidoModel.número & ". " & Err.Description, " ", " ", MailPriority.High, "", "")
                 mensagens.Text = mensagens.Text & Now & " - *** Erro Durante Leitura do Próximo Cliente. " & PedidoModel.número & " " & Err.Description & vbNewLine
                 MeuLog.log(Now & " - *** Erro Durante Leitura do Próximo Cliente. " & PedidoModel.número & " " & Err.Description, App_Path() & "Pedidositelog.dat")
+                PedidoComErro = True
+                Exit Sub
             Finally
-                MyDr.Close()
+                If MyDr IsNot Nothing Then MyDr.Close()
                 MyDr = Nothing
             End Try
 
@@ -147,8 +150,9 @@ Partial Public Class PedidoSiteServer
             MeuLog.log(Now & " - Verificando Código IBGE. ", App_Path() & "Pedidositelog.dat")
 
             ' Municipality codes are read through a separate connection, ConexaoIbge, and the city
-            ' name passes through SubstituiAcentos before the match. When no row matches, code 0
-            ' is stored with the address and an e-mail is sent, but the import goes on.
+            ' name passes through SubstituiAcentos before the match. When no row matches, or the
+            ' lookup fails, code 0 is stored with the address and an e-mail is sent, but the import
+            ' goes on.
             MySql = " select * from Ibge where nomemunic=? and estado =?"
             cmd = New OleDbCommand(MySql, ConexaoIbge)
             cmd.Parameters.AddWithValue("?", SubstituiAcentos(PedidoModel.ModelEndereço.Cidade) & "")
@@ -174,8 +178,9 @@ Partial Public Class PedidoSiteServer
                 EnviarEmail(" ", "Mivirio - Erro Durante Leitura do Código IBGE no Pedido: " & PedidoModel.número & ". " & Err.Description, " ", " ", MailPriority.High, "", "")
                 mensagens.Text = mensagens.Text & Now & " - *** Erro Durante Leitura do Código IBGE. " & PedidoModel.número & " " & Err.Description & vbNewLine
                 MeuLog.log(Now & " - *** Erro Durante Leitura do Código IBGE. " & PedidoModel.número & " " & Err.Description, App_Path() & "Pedidositelog.dat")
+                ws_ibge = 0
             Finally
-                MyDr.Close()
+                If MyDr IsNot Nothing Then MyDr.Close()
                 MyDr = Nothing
             End Try
 
@@ -224,7 +229,7 @@ Partial Public Class PedidoSiteServer
             ' ws_IBGE is reused here, so from this point it holds the delivery city's code for the
             ' insert below.
             cmd.Parameters.AddWithValue("?", SubstituiAcentos(PedidoModel.CidadeEntrega) & "")
-            cmd.Parameters.AddWithValue("?", Trim(PedidoModel.ModelEndereço.Estado))
+            cmd.Parameters.AddWithValue("?", Trim(PedidoModel.EstadoEntrega))
             Try
                 If ConexaoIbge.State = ConnectionState.Closed Then cmd.Connection.Open()
                 cmd.CommandTimeout = 0
@@ -245,8 +250,9 @@ Partial Public Class PedidoSiteServer
                 EnviarEmail(" ", "Mivirio - Erro Durante Leitura do Código IBGE no Pedido: " & PedidoModel.número & ". " & Err.Description, " ", " ", MailPriority.High, "", "")
                 mensagens.Text = mensagens.Text & Now & " - *** Erro Durante Leitura do Código IBGE. " & PedidoModel.número & " " & Err.Description & vbNewLine
                 MeuLog.log(Now & " - *** Erro Durante Leitura do Código IBGE. " & PedidoModel.número & " " & Err.Description, App_Path() & "Pedidositelog.dat")
+                ws_ibge = 0
             Finally
-                MyDr.Close()
+                If MyDr IsNot Nothing Then MyDr.Close()
                 MyDr = Nothing
             End Try
 
@@ -390,8 +396,9 @@ Partial Public Class PedidoSiteServer
                 EnviarEmail(" ", "Mivirio - Erro Durante Leitura do Código IBGE no Pedido: " & PedidoModel.número & ". " & Err.Description, " ", " ", MailPriority.High, "", "")
                 mensagens.Text = mensagens.Text & Now & " - *** Erro Durante Leitura do Código IBGE. " & PedidoModel.número & " " & Err.Description & vbNewLine
                 MeuLog.log(Now & " - *** Erro Durante Leitura do Código IBGE. " & PedidoModel.número & " " & Err.Description, App_Path() & "Pedidositelog.dat")
+                ws_ibge = 0
             Finally
-                MyDr.Close()
+                If MyDr IsNot Nothing Then MyDr.Close()
                 MyDr = Nothing
             End Try
 
@@ -435,7 +442,7 @@ Partial Public Class PedidoSiteServer
             MySql = " select * from Ibge where nomemunic=? and estado =?"
             cmd = New OleDbCommand(MySql, ConexaoIbge)
             cmd.Parameters.AddWithValue("?", SubstituiAcentos(PedidoModel.CidadeEntrega) & "")
-            cmd.Parameters.AddWithValue("?", Trim(PedidoModel.ModelEndereço.Estado))
+            cmd.Parameters.AddWithValue("?", Trim(PedidoModel.EstadoEntrega))
             Try
                 cmd.Connection.Open()
                 cmd.CommandTimeout = 0
@@ -454,9 +461,10 @@ Partial Public Class PedidoSiteServer
             Catch ex As Exception
                 mensagens.Text = mensagens.Text & Now & " - *** Erro Durante Localização Código Ibge do Cliente: " & ws_CódigoCliente & vbNewLine
                 MeuLog.log(Now & " - *** Erro Durante Localização Código Ibge do Cliente: " & ws_CódigoCliente, App_Path() & "Pedidositelog.dat")
+                ws_ibge = 0
 
             Finally
-                MyDr.Close()
+                If MyDr IsNot Nothing Then MyDr.Close()
                 MyDr = Nothing
             End Try
             Try

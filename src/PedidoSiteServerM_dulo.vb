@@ -50,12 +50,13 @@ Module PedidoSiteServerMódulo
         Return AppDomain.CurrentDomain.BaseDirectory
     End Function
     ''' <summary>
-    ''' Removes ', ´ and &amp;, for example "D'Ávila &amp; Cia" becomes "DÁvila  Cia".
+    ''' Trims the text and removes ', ´ and &amp;, for example "D'Ávila &amp; Cia" becomes "DÁvila  Cia".
     ''' </summary>
     Public Function EliminaAspas(ByVal texto As String)
 
         Dim Novo_Texto
         Dim cont As Integer
+        texto = Trim(texto)
         For cont = 1 To Len(Trim(texto))
             If Mid(texto, cont, 1) = "'" Or Mid(texto, cont, 1) = "´" Or Mid(texto, cont, 1) = "&" Then
             Else

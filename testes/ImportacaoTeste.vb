@@ -11,7 +11,8 @@ Public Class ImportacaoTeste
 
     <Fact>
     Public Sub PedidoPagoDeClienteEProdutoNovosEGravadoComParcelasEImpresso()
-        PedidoNaLoja(1001, 1001)
+        PedidoNaLoja(1001, 1001, "<parcelas>2</parcelas>", "<parcelas>3</parcelas>",
+                     "<cidade>Rio de Janeiro</cidade>", "<cidade>São Paulo</cidade>", "<estado>RJ</estado>" & vbLf & "  </entrega>", "<estado>SP</estado>" & vbLf & "  </entrega>")
         Executar("emp01", "insert into produtosSite (Descrição, ncm, cest, cst) values ('CAFE TORRADO E MOIDO 500g', '09012100', '17.096.00', '000')")
 
         NaJanela(
@@ -24,13 +25,14 @@ Public Class ImportacaoTeste
 
         Assert.Equal(1001L, Valor("select PedidoVenda from status"))
         Assert.Equal({"1|MARIA DA SILVA|maria.silva@exemplo.com.br"}, Linhas("select codigoCliente, RazaoSocial, Email from clientes where CgcCpf = '12345678909'"))
-        Assert.Equal({"1|Rua Gavião Peixoto|Niterói|3303302", "2|Avenida Rio Branco|Rio de Janeiro|3304557"},
+        Assert.Equal({"1|Rua Gavião Peixoto|Niterói|3303302", "2|Avenida Rio Branco|São Paulo|3550308"},
                      Linhas("select codigo, rua, cidade, codmunicípio from enderecos where codcli = 1 order by codigo"))
         Assert.Equal({"1|2126101234", "2|21987654321"}, Linhas("select codigo, telefone from telefones where codcli = 1 order by codigo"))
         Assert.Equal({"00001|7891000100103|09012100|1709600|0,242|0,5"}, Linhas("select estoque_codigo, estoque_codbarras, ncm, cest, tributo, estoque_pesoliq from produtos"))
         Assert.Equal({"0||2|50,80|2,00|1|00", "1|00001|2|18,90|0|1|00", "2||1|15,00|0|1|00", "3|99999|1|0|2,00|1|00"},
                      Linhas("select lançamento, produto, qte, valor, desconto, cliente, statuspedido from pedidos where número = 1001 order by lançamento"))
-        Assert.Equal({"1001|1|25,40", "1001|1|25,40"}, Linhas("select NumeroTitulo, IdCliente, Valor from recebimento"))
+        ' 50,80 em três: a última parcela leva o centavo que sobra.
+        Assert.Equal({"1001|1|16,93", "1001|1|16,93", "1001|1|16,94"}, Linhas("select NumeroTitulo, IdCliente, Valor from recebimento"))
     End Sub
 
     <Fact>
@@ -67,12 +69,13 @@ Public Class ImportacaoTeste
             "insert into clientes (codigoCliente, RazaoSocial, CgcCpf, Email) values (7, 'BOA VISTA', '12.345.678/0001-95', 'antigo@boavista.com.br');" &
             "insert into enderecos (codcli, codigo, rua, numero) values (7, 1, 'Rua das Flores', '10'), (7, 2, 'Rua das Flores', '10');" &
             "insert into telefones (codcli, codigo, telefone) values (7, 1, '2100000000')")
-        PedidoNaLoja(1002, 1002)
+        PedidoNaLoja(1002, 1002, "<cidade>Rio de Janeiro</cidade>" & vbLf & "    <cep>20010-000</cep>" & vbLf & "    <estado>RJ</estado>" & vbLf & "  </entrega>",
+                     "<cidade>São Paulo</cidade>" & vbLf & "    <cep>20010-000</cep>" & vbLf & "    <estado>SP</estado>" & vbLf & "  </entrega>")
 
         NaJanela(Sub(janela) Assert.True(Esperar(Function() janela.mensagens.Text.Contains("Pedido Concluído - 1002"))))
 
         Assert.Equal({"7|MERCADO BOA VISTA LTDA|compras@boavista.com.br"}, Linhas("select codigoCliente, RazaoSocial, Email from clientes"))
-        Assert.Equal({"1|100|3304557", "2|100|3304557"}, Linhas("select codigo, numero, codmunicípio from enderecos where codcli = 7 order by codigo"))
+        Assert.Equal({"1|100|3304557", "2|100|3550308"}, Linhas("select codigo, numero, codmunicípio from enderecos where codcli = 7 order by codigo"))
         Assert.Equal({"1|2122220000"}, Linhas("select codigo, telefone from telefones where codcli = 7"))
         Assert.Equal(7L, Valor("select cliente from pedidos where número = 1002 and lançamento = 0"))
     End Sub
@@ -128,6 +131,36 @@ Public Class ImportacaoTeste
                 Assert.True(Esperar(Function() janela.mensagens.Text.Contains("Pedido Concluído - 1001")))
                 Assert.True(Esperar(Function() Servidores.Assuntos().Contains("Lojcomm - Divergencia de Valores Na Leitura do Pedido: 1001")))
             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ProdutoQueNaoGravaDeixaOPedidoParaAProximaLeitura()
+        Executar("emp01", "create trigger bloqueio before insert on produtos begin select raise(abort, 'produtos bloqueado'); end")
+        PedidoNaLoja(1001, 1001)
+
+        NaJanela(
+            Sub(janela)
+                Assert.True(Esperar(Function() janela.mensagens.Text.Contains("Erros Durante Inclusão do Produto")))
+                Assert.Equal(0L, Valor("select count(*) from pedidos"))
+                Assert.Equal(1000L, Valor("select PedidoVenda from status"))
+
+                Executar("emp01", "drop trigger bloqueio")
+                Assert.True(Esperar(Function() janela.mensagens.Text.Contains("Pedido Concluído - 1001")))
+            End Sub)
+
+        Assert.Equal("00001", Valor("select produto from pedidos where número = 1001 and lançamento = 1"))
+        Assert.Equal(1L, Valor("select count(*) from clientes"))
+    End Sub
+
+    <Fact>
+    Public Sub SemOBancoIbgeOPedidoEGravadoComMunicipioZero()
+        File.Delete(Path.Combine(Dados, "Ibge.mdb"))
+        PedidoNaLoja(1001, 1001)
+
+        NaJanela(Sub(janela) Assert.True(Esperar(Function() janela.mensagens.Text.Contains("Pedido Concluído - 1001"))))
+
+        Assert.Equal({"1|0", "2|0"}, Linhas("select codigo, codmunicípio from enderecos order by codigo"))
+        Assert.Equal(1001L, Valor("select PedidoVenda from status"))
     End Sub
 
 End Class
