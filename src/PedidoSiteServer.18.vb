@@ -25,9 +25,9 @@ Partial Public Class PedidoSiteServer
              & " order by número "      'para pedido de site
         Conexao = New OleDbConnection(connectionStringPedidos)
         cmd = New OleDbCommand(MySql, Conexao)
-        If Conexao.State = ConnectionState.Closed Then Conexao.Open()
         Application.DoEvents()
         Try
+            If Conexao.State = ConnectionState.Closed Then Conexao.Open()
             ' A timeout of 0 lets the query run with no time limit.
             cmd.CommandTimeout = 0
             MyDr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
@@ -128,8 +128,8 @@ Partial Public Class PedidoSiteServer
         End If
 
         ' Every date is counted from Today, and the order's weekday only adds days. With Dias at
-        ' 3, an order placed on a Thursday, Friday or Saturday gets Today plus 5, and a Monday
-        ' order gets Today plus 3.
+        ' 3, an order placed on a Thursday, Friday or Saturday gets Today plus 5, a Sunday order
+        ' Today plus 4, and a Monday order Today plus 3.
         If PedidoModel.data.DayOfWeek = DayOfWeek.Monday Then ' 3 dias para segunda é dia 2 que será "hoje"
             DataEntrega = DateAdd("d", Dias, Today)
         ElseIf PedidoModel.data.DayOfWeek = DayOfWeek.Thursday Then 'data da compra - Dia 2 pois hoje será segunda
@@ -138,7 +138,7 @@ Partial Public Class PedidoSiteServer
             DataEntrega = DateAdd("d", Dias + 2, Today)
         ElseIf PedidoModel.data.DayOfWeek = DayOfWeek.Saturday Then 'data da compra                  '17/09/2016
             DataEntrega = DateAdd("d", Dias + 2, Today)
-        ElseIf PedidoModel.data.DayOfWeek = 7 Then 'data da compra                   '17/09/2016
+        ElseIf PedidoModel.data.DayOfWeek = DayOfWeek.Sunday Then 'data da compra                   '17/09/2016
             DataEntrega = DateAdd("d", Dias + 1, Today)
         Else     'todos os demais dias,      
             DataEntrega = DateAdd("d", Dias, Today)
@@ -189,7 +189,7 @@ Partial Public Class PedidoSiteServer
             mensagens.Text = mensagens.Text & Now & " - *** Erro Lendo Produto ( Faltas ) : " & CodPro & " " & Err.Description
             MeuLog.log(Now & " - *** Erro Lendo Produto ( Faltas ) : " & CodPro & " " & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
-            MydrPro.Close()
+            If MydrPro IsNot Nothing Then MydrPro.Close()
             MydrPro = Nothing
         End Try
     End Sub
@@ -246,7 +246,7 @@ Partial Public Class PedidoSiteServer
                & " order by número"
         Conexao = New OleDbConnection(connectionStringGarmevio)
         cmd = New OleDbCommand(MySql, Conexao)
-        Dim Numped As String, UltimoSinc As String
+        Dim Numped As String = "", UltimoSinc As String
         Try
             If Conexao.State = ConnectionState.Closed Then Conexao.Open()
             cmd.CommandTimeout = 0
@@ -260,12 +260,12 @@ Partial Public Class PedidoSiteServer
             End While
         Catch ex As Exception
             RotinaVerificarPagos = False
-            EnviarEmail(" ", "Lojcomm - Erro Verificando Pedidos Pagos: " & Trim(PedidoModel.número), " ", "", MailPriority.High, "", "")
+            EnviarEmail(" ", "Lojcomm - Erro Verificando Pedidos Pagos: " & Trim(Numped), " ", "", MailPriority.High, "", "")
             mensagens.Text = mensagens.Text & Now & " - *** Erro Verificando Pedidos Pagos. " & Err.Description
             MeuLog.log(Now & " - *** Erro Verificando Pedidos Pagos. " & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
             RotinaVerificarPagos = False
-            MyDr.Close()
+            If MyDr IsNot Nothing Then MyDr.Close()
             MyDr = Nothing
             mensagens.Text = mensagens.Text & Now & " - Concluiu Verificação de Pedidos Pagos. " & vbCrLf
             MeuLog.log(Now & " - Concluiu Verificação de Pedidos Pagos. ", App_Path() & "Pedidositelog.dat")
