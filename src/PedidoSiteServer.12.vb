@@ -81,7 +81,7 @@ Partial Public Class PedidoSiteServer
             ' With CloseConnection, closing the reader in Finally also closes ConexaoMovto.
             MyDr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             ' Any row means an 'S' movement already exists for this order number and date. ws_erro
-            ' = 1 then blocks the stock update below.
+            ' = 1 then blocks the stock update below, as it does when the movement can't be read.
             If MyDr.Read() Then
                 EnviarEmail(" ", "Lojcomm - Ja Existe Movimento Para o Pedido: " & NúmeroDoPedido & ", no Banco de Dados Garmevio, Estoque Não Atualizado." & Err.Description, " ", " ", MailPriority.High, "", "")
                 mensagens.Text = mensagens.Text & Now & " *** Atenção! Ja Existe Movimento Para o Pedido: " & NúmeroDoPedido & ", no Banco de Dados Garmevio, Estoque Não Atualizado." & vbCrLf
@@ -94,6 +94,7 @@ Partial Public Class PedidoSiteServer
             mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Leitura do Movimento, " & _
                 "Pedido: " & PróximoPedido.Text & ", No Garmevio. " & Err.Description & vbCrLf
             log(Now & " - *** Ocorreram Erros Durante Leitura do Movimento, Pedido: " & PróximoPedido.Text & ", No Garmevio. " & Err.Description, App_Path() & "Pedidositelog.dat")
+            ws_erro = 1
         Finally
             If MyDr IsNot Nothing Then MyDr.Close()
             ' Clearing the shared field lets a later call that fails before ExecuteReader skip

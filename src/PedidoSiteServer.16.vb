@@ -195,6 +195,7 @@ Partial Public Class PedidoSiteServer
     Private Sub AtualizarEstoqueGeral()
         Dim MSai As String = ""
         Dim Estoque As Double
+        Dim Produto As Object = ""
 
         ConexaoGarmevio = New OleDbConnection(connectionStringGarmevio)
         ' The Estoque alias is the physical stock: the previous balance plus entries minus exits.
@@ -212,6 +213,7 @@ Partial Public Class PedidoSiteServer
             Registros = 0
             Cursor.Current = Cursors.WaitCursor
             While MyDr.Read
+                Produto = MyDr("estoque_codigo")
                 ' Available stock depends on the reserve. If the reserve is below physical stock,
                 ' the minimum stock is also held back, and the result is clamped at zero. For
                 ' example, with 10 in stock, a minimum of 3 and 4 reserved, 3 are available; with
@@ -242,9 +244,9 @@ Partial Public Class PedidoSiteServer
             ' entries are written whether or not an error occurred.
             Exit Sub
         Catch ex As Exception
-            EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Atualização de Estoque do Produto: " & MyDr("estoque_codigo") & " " & Err.Description, " ", "", System.Net.Mail.MailPriority.High, "", "")
-            mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Atualização de Estoque do Produto: " & MyDr("estoque_codigo") & " " & Err.Description & vbCrLf
-            MeuLog.log(Now & " - *** Ocorreram Erros Durante Atualização de Estoque do Produto: " & MyDr("estoque_codigo") & " " & Err.Description, App_Path() & "Pedidositelog.dat")
+            EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Atualização de Estoque do Produto: " & Produto & " " & Err.Description, " ", "", System.Net.Mail.MailPriority.High, "", "")
+            mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Atualização de Estoque do Produto: " & Produto & " " & Err.Description & vbCrLf
+            MeuLog.log(Now & " - *** Ocorreram Erros Durante Atualização de Estoque do Produto: " & Produto & " " & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
             MeuLog.log(String.Format(Now & " - Encerrando Atualização de Estoque"), App_Path() & "EstoqueGeral.dat")
             MeuLog.log(MSai, App_Path() & "EstoqueGeral.dat")

@@ -12,6 +12,7 @@ Partial Public Class PedidoSiteServer
 
 #Region "Verifica Grades e Ajusta Preço"
     Private Sub Verificar_Grade()
+        Dim CodProd As Object = ""
         ConexaoLojComm = New OleDbConnection(ConnectionstringLojComm)
         MySql = "SELECT  tbl_prod.codprod,tbl_grid.codgrid,tbl_grid.ref,tbl_prices.prc  FROM tbl_prod,tbl_grid,tbl_prices " &
              "where tbl_prod.codprod=tbl_grid.codprod and tbl_grid.codgrid=tbl_prices.codgrid and ref <> ''  order by ref"
@@ -42,18 +43,20 @@ Partial Public Class PedidoSiteServer
 
 
             While MyDr.Read()
+                CodProd = MyDr("codprod")
                 Verificar_Preço(MyDr("ref"))
                 ' ws_erro is set by Verificar_Preço: 0 when the code was found and its price read,
                 ' 1 when it was not found or the read failed.
                 If ws_erro = 0 Then
-                    ws_contaerros = ws_contaerros + 1
                     ws_contador = ws_contador + 1
+                Else
+                    ws_contaerros = ws_contaerros + 1
                 End If
             End While
         Catch ex As Exception
-            mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Leitura do Produto: " & MyDr("codprod") & ". " & Err.Description & vbCrLf
+            mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Leitura do Produto: " & CodProd & ". " & Err.Description & vbCrLf
 
-            MeuLog.log(Now & " - *** Ocorreram Erros Durante Leitura do Produto: " & MyDr("codprod") & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
+            MeuLog.log(Now & " - *** Ocorreram Erros Durante Leitura do Produto: " & CodProd & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
 
         Finally
 
@@ -100,8 +103,8 @@ Partial Public Class PedidoSiteServer
                 ws_erro = 1
             End If
         Catch ex As Exception
-            mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Leitura do Preço do Produto: " & MydrPro("estoque_codigo") & ". " & Err.Description & vbCrLf
-            MeuLog.log(Now & " - *** Ocorreram Erros Durante Leitura do Preço do Produto: " & MydrPro("estoque_codigo") & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
+            mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Leitura do Preço do Produto: " & Codpro & ". " & Err.Description & vbCrLf
+            MeuLog.log(Now & " - *** Ocorreram Erros Durante Leitura do Preço do Produto: " & Codpro & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
             ws_erro = 1
         Finally
             ConexaoGarmevio.Close()

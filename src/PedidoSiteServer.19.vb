@@ -25,9 +25,9 @@ Partial Public Class PedidoSiteServer
         ConexaoPedidos = New System.Data.OleDb.OleDbConnection(connectionStringPedidos)
         ' Lets the form repaint the messages box before the database work starts.
         Application.DoEvents()
-        ' The For bound is evaluated once, so component lines appended below are not themselves
-        ' looked up as kits.
-        For i As Int32 = 0 To PedidoModel.ModelItensDoPedido.Count - 1
+        ' The lines are walked from the last to the first, so component lines appended below are
+        ' not themselves looked up as kits, and removing a kit line shifts no line still to come.
+        For i As Int32 = PedidoModel.ModelItensDoPedido.Count - 1 To 0 Step -1
             'Ignorar se for frete.
 
             If PedidoModel.ModelItensDoPedido.Item(i).Descrição = "Frete" Then
@@ -117,10 +117,11 @@ Partial Public Class PedidoSiteServer
                             mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Obtendo Estoque do Item do Kit: " & MyDrKitsItens("codpro") & ", Do Pedido: " & PedidoModel.número & ". "
                             MeuLog.log(Now() & " - *** Ocorreram Erros Obtendo Estoque do Item do Kit: " & MyDrKitsItens("codpro") & ", Do Pedido: " & PedidoModel.número & ". ", App_Path() & "Pedidositelog.dat")
                             EnviarEmail(" ", "Mivirio - Ocorreram Erros Obtendo Estoque do Item do Kit : " & MyDrKitsItens("codpro") & ", Do Pedido: " & PedidoModel.número & ". " & Err.Description, " ", " ", MailPriority.High, "", "")
+                            GoTo naoAtualizar
                         End Try
-                        ' Subtracts the component's per-kit quantity from KitsItens from the stock
+                        ' Subtracts the component's quantity for the kits ordered from the stock
                         ' read from the site.
-                        ws_EstoqueLoja = EstoqueKit - MyDrKitsItens("qtde")
+                        ws_EstoqueLoja = EstoqueKit - MyDrKitsItens("qtde") * PedidoModel.ModelItensDoPedido(i).qte
                         Try
                             ' A setting of N, in any case, skips the site update by jumping to the
                             ' end of this iteration.
@@ -153,7 +154,7 @@ naoAtualizar:
                 EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Leitura do Kit No Pedido : " & PedidoModel.número & ",Produto: " & PedidoModel.ModelItensDoPedido.Item(i).produto & " " & Err.Description, " ", " ", MailPriority.High, "", "")
             Finally
                 ' Closing the kit reader also closes the connection because of CloseConnection.
-                If ConexaoPedidos.State = ConnectionState.Open Then
+                If ConexaoPedidos.State = ConnectionState.Open AndAlso MyDrKits IsNot Nothing Then
                     MyDrKits.Close()
                     MyDrKits = Nothing
                 End If
@@ -196,7 +197,7 @@ pulardescontoefrete:
                 MeuLog.log(Now() & " - ***  Ocorreram Erros Durante Verificação do Item Avulso no Kit (VerificarItensNoKit), No Pedido: " & PedidoModel.número & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
                 ws_erro = 1
             Finally
-                MyDrKits.Close()
+                If MyDrKits IsNot Nothing Then MyDrKits.Close()
                 MyDrKits = Nothing
                 ws_erro = 0
             End Try

@@ -41,6 +41,8 @@ Partial Public Class PedidoSiteServer
             EnviarEmail(" ", "Lojcomm - Ocorreram Erros Durante Abertura de Conexão em Verificar montagem Kits. " + Err.Description, " ", " ", MailPriority.High, "", "")
             Me.mensagens.Text = Me.mensagens.Text + Now + " - *** " + "Ocorreram Erros Durante Abertura de Conexão em Verificar montagem Kits." + Err.Description + vbCrLf
             MeuLog.log(Now + " - *** " + "Ocorreram Erros Durante Abertura de Conexão em Verificar montagem Kits. " + Err.Description, App_Path() + "Pedidositelog.dat")
+            If ConexaoPedidos.State = ConnectionState.Open Then ConexaoPedidos.Close()
+            Exit Sub
         End Try
 
         If MyDrKits.HasRows Then
@@ -60,8 +62,10 @@ Partial Public Class PedidoSiteServer
                 If ConexaoPedidos.State = ConnectionState.Closed Then ConexaoPedidos.Open()
                 cmd.CommandTimeout = 0
                 MyDrKitsItens = cmd.ExecuteReader(CommandBehavior.CloseConnection)
-                ' Reset per kit so the minimum is taken only over this kit's components.
+                ' Reset per kit so the minimum is taken only over this kit's components, and a kit
+                ' with no component read sends 0, not the previous kit's stock.
                 Primeira = True
+                EstoqueKit = 0
 
                 While MyDrKitsItens.Read()
 

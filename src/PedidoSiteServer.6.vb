@@ -25,7 +25,7 @@ Partial Public Class PedidoSiteServer
             Case "PAGO" : CodSit = "3"
             Case "ENVIADO PARA TRANSPORTADORA" : CodSit = "4"
             Case "FINALIZADO" : CodSit = "5"
-            Case "CANCELADO""" : CodSit = "6"
+            Case "CANCELADO" : CodSit = "6"
 
         End Select
 

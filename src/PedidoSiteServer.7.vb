@@ -138,7 +138,7 @@ Partial Public Class PedidoSiteServer
                     mensagens.Text = mensagens.Text + CStr(Now) + " - Consultou Estoque/Falta do Item: " + CStr(i + 1) + " do Garmevio: " + CStr(PedidoModel.número) + vbNewLine
                     MeuLog.log(CStr(Now) + " - Consultou Estoque/Falta do Item: " + CStr(i + 1) + " do Garmevio: " + CStr(PedidoModel.número), App_Path() + "Pedidositelog.dat")
 
-                    MyDr.Close()
+                    If MyDr IsNot Nothing Then MyDr.Close()
                     MyDr = Nothing
                 End Try
 proximoitem:
@@ -466,7 +466,7 @@ gravaritem:
                 mensagens.Text = mensagens.Text + CStr(Now) + " - *** Ocorreram Erros Durante Inclusão do Item Promocional No Pedido: " + CStr(PedidoModel.número) + ". " + Err.Description + vbNewLine
                 MeuLog.log(CStr(Now) + " - *** Ocorreram Erros Durante Inclusão do Item Promocional No Pedido: " + CStr(PedidoModel.número) + ". " + Err.Description, App_Path() + "Pedidositelog.dat")
             Finally
-                MydrPromoção.Close()
+                If MydrPromoção IsNot Nothing Then MydrPromoção.Close()
                 MydrPromoção = Nothing
                 MyDrItemPromoção = Nothing
                 MydrPedido = Nothing
