@@ -71,7 +71,7 @@ Partial Public Class PedidoSiteServer
                     ' read.
                     If Not OctopusServer.setPrice(BLL.PedidoSite.WebserviceToken, MyDr!estoque_codigo, MyDr!estoque_promocao, 1) Then
                         ' * prevenção * 
-
+                        Pr = Pr & MyDr!estoque_codigo & vbCrLf
                     Else
                         ' This holds the last confirmed code. The error messages below report this
                         ' code, not necessarily the product being processed when the error
@@ -128,8 +128,8 @@ Partial Public Class PedidoSiteServer
             Try
                 ' All reserves must be zeroed before the rebuild below, because it adds each
                 ' product's total onto the current value. Running the additions without this reset
-                ' would count reservations twice. A failure here is only logged, and the rebuild
-                ' still runs.
+                ' would count reservations twice. A failure here is logged and the rebuild does not
+                ' run.
                 MySql = " update produtos set estoque_reserva='0'"
                 If ConexaoGarmevio.State = ConnectionState.Closed Then ConexaoGarmevio.Open()
                 cmd = New OleDbCommand(MySql, ConexaoGarmevio)
@@ -139,6 +139,8 @@ Partial Public Class PedidoSiteServer
                 Catch ex As Exception
                     mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Limpeza de Produtos em Reserva. " & Err.Description & vbCrLf
                     MeuLog.log(Now & " - *** Ocorreram Erros Limpeza de Produtos em Reserva. " & Err.Description, App_Path() & "Pedidositelog.dat")
+                    ConexaoGarmevio.Close()
+                    Exit Sub
                 Finally
                 End Try
 
@@ -174,6 +176,7 @@ Partial Public Class PedidoSiteServer
                     mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Verificação de pedidos Com Reserva. " & Err.Description & vbCrLf
                     MeuLog.log(Now & " - *** Ocorreram Erros Durante Verificação de pedidos Com Reserva. " & Err.Description, App_Path() & "Pedidositelog.dat")
                 Finally
+                    If MyDr IsNot Nothing Then MyDr.Close() : MyDr = Nothing
                     EnviarEmail(" ", "Mivirio - Verificação de Pedidos Com Reserva, Foram Lidos " & Registros & " Registros. ", " ", "", System.Net.Mail.MailPriority.High, "", "")
                     mensagens.Text = mensagens.Text & Now & " - Verificação de Pedidos Com Reserva. Foram Lidos " & Registros & " Registros. " & vbCrLf
                     MeuLog.log(Now & " - Verificação de Pedidos Com Reserva. Foram Lidos " & Registros & " Registros. ", App_Path() & "Pedidositelog.dat")
@@ -248,6 +251,7 @@ Partial Public Class PedidoSiteServer
             mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Atualização de Estoque do Produto: " & Produto & " " & Err.Description & vbCrLf
             MeuLog.log(Now & " - *** Ocorreram Erros Durante Atualização de Estoque do Produto: " & Produto & " " & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
+            If MyDr IsNot Nothing Then MyDr.Close() : MyDr = Nothing
             MeuLog.log(String.Format(Now & " - Encerrando Atualização de Estoque"), App_Path() & "EstoqueGeral.dat")
             MeuLog.log(MSai, App_Path() & "EstoqueGeral.dat")
             EnviarEmail(" ", "Mivirio - Atualização de Estoque Concluída, Foram Lidos " & Registros & " Registros. ", " ", "", System.Net.Mail.MailPriority.High, "", "")

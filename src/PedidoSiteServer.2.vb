@@ -93,7 +93,8 @@ Partial Public Class PedidoSiteServer
             End If
         Catch ex As Exception
             ' After a failed read, ws_erro is set and the grid refresh, counters and automatic
-            ' monitoring start are skipped. The Finally block still closes the reader.
+            ' monitoring start are skipped. The Finally block still closes the reader, or the
+            ' connection when no reader was made.
             EnviarEmail(" ", " Lojcomm - Erro Durante Leitura do Último Pedido. " & Err.Description, "", "", MailPriority.High, "", "")
             mensagens.Text = mensagens.Text & Now() & "Erro Durante Leitura do Último Pedido. " & Err.Description & vbNewLine
             MeuLog.log(Now & " - Erro Durante Leitura do Último Pedido. " & Err.Description, Me.App_Path + "Pedidositelog.dat")
@@ -104,6 +105,7 @@ Partial Public Class PedidoSiteServer
                 MyDr.Close()
             End If
             MyDr = Nothing
+            If ConexaoGarmevio.State = ConnectionState.Open Then ConexaoGarmevio.Close()
         End Try
 
         AtualizarGrid()

@@ -162,7 +162,7 @@ Partial Public Class PedidoSiteServer
 
     Private Sub VerificarImpostoIBPT(ByVal NCM As String)
 
-        If Trim(Fu_le_Meuini("BancoDeDados", "local", 200) & "\imposto.mdb") <> "" Then
+        If Dir(Fu_le_Meuini("BancoDeDados", "local", 200) & "\imposto.mdb", FileAttribute.Normal) <> "" Then
             If Trim(NCM) <> "" Then
                 ConexaoImposto = New OleDbConnection(ConnectionStringImposto)
                 If UCase(Fu_le_Meuini("NotaFiscal", "ImpostoIBPTEstado", 3)) <> "" Then

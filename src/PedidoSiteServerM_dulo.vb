@@ -412,9 +412,13 @@ Fu_Erro:
         Dim cont As Integer
         For cont = 1 To Len(descrição)
             If Mid(descrição, cont, 2) = "0g" Then
-                ' When "0g" starts at the first or second character, the start is below 1 and Mid
-                ' throws.
-                Novo_Peso = Mid(descrição, cont - 2, 3)
+                ' When "0g" starts at the first or second character, the weight is the text before
+                ' it, so "50g CAFE" gives "50".
+                If cont < 3 Then
+                    Novo_Peso = Mid(descrição, 1, cont)
+                Else
+                    Novo_Peso = Mid(descrição, cont - 2, 3)
+                End If
                 Exit For
             End If
         Next
