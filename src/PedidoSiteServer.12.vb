@@ -78,7 +78,8 @@ Partial Public Class PedidoSiteServer
             cmd.Connection.Open()
             ' A timeout of 0 makes the query wait with no time limit.
             cmd.CommandTimeout = 0
-            ' With CloseConnection, closing the reader in Finally also closes ConexaoMovto.
+            ' With CloseConnection, closing the reader in Finally also closes ConexaoMovto. When no
+            ' reader was made, Finally closes the connection itself.
             MyDr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             ' Any row means an 'S' movement already exists for this order number and date. ws_erro
             ' = 1 then blocks the stock update below, as it does when the movement can't be read.
@@ -100,6 +101,7 @@ Partial Public Class PedidoSiteServer
             ' Clearing the shared field lets a later call that fails before ExecuteReader skip
             ' closing a reader again.
             MyDr = Nothing
+            If ConexaoMovto.State = ConnectionState.Open Then ConexaoMovto.Close()
         End Try
 
         ' Stock is updated only for Operação = 1 and only when no existing movement was found.

@@ -41,6 +41,8 @@ Partial Public Class PedidoSiteServer
             ' CloseConnection ties ConexaoPedidos to this reader, so closing the reader also
             ' closes that connection. It stays open while the loop reads.
             MydrPedido = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            ' A failed line sets ws_erro to 1 and the loop goes on with the next line.
+            ws_erro = 0
             While MydrPedido.Read
 
                 'Atualizando Estoque do Produto - Pedido
@@ -57,21 +59,17 @@ Partial Public Class PedidoSiteServer
                 Try
                     cmd.CommandTimeout = 0
                     cmd.ExecuteNonQuery()
+                    mensagens.Text = mensagens.Text & Now() & " - Estoque Atualizado " & NúmeroDoPedido & " Produto: " & Trim(MydrPedido("produto")) & vbCrLf
+                    MeuLog.log(Now() & " - Estoque Atualizado " & NúmeroDoPedido & " Produto: " & Trim(MydrPedido("produto")), App_Path() & "Pedidositelog.dat")
 
                 Catch Ex As Exception
                     Call EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Atualização do Estoque do Pedido: " & Trim(NúmeroDoPedido) & ", Produto: " & MydrPedido("produto") & " " & Err.Description, "", "", MailPriority.High, "", "")
 
                     mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Durante Atualização do Estoque do Pedido: " & Trim(NúmeroDoPedido) & ", Produto: " & Trim(MydrPedido("produto")) & " " & Err.Description & vbCrLf
                     MeuLog.log(Now() & " - *** Ocorreram Erros Durante Atualização do Estoque do Pedido: " & Trim(NúmeroDoPedido) & ", Produto: " & Trim(MydrPedido("produto")) & " " & Err.Description, App_Path() & "Pedidositelog.dat")
+                    ws_erro = 1
 
                 Finally
-                    ' This runs even after a failed update, so the log then shows the error
-                    ' followed by this line.
-                    mensagens.Text = mensagens.Text & Now() & " - Estoque Atualizado " & NúmeroDoPedido & " Produto: " & Trim(MydrPedido("produto")) & vbCrLf
-                    MeuLog.log(Now() & " - Estoque Atualizado " & NúmeroDoPedido & " Produto: " & Trim(MydrPedido("produto")), App_Path() & "Pedidositelog.dat")
-                    ' A failed line does not stop the loop and leaves ws_erro at 0. Only the outer
-                    ' catch sets it to 1.
-                    ws_erro = 0
                     If ConexaoProduto.State = ConnectionState.Open Then
                         ConexaoProduto.Close()
                     End If
@@ -104,15 +102,15 @@ Partial Public Class PedidoSiteServer
                 Try
                     cmd.CommandTimeout = 0
                     cmd.ExecuteNonQuery()
+                    mensagens.Text = mensagens.Text & Now() & " - Movimento Atualizado " & NúmeroDoPedido & " Produto: " & Trim(MydrPedido("produto")) & vbCrLf
+                    MeuLog.log(Now() & " - Movimento Atualizado " & NúmeroDoPedido & " Produto: " & Trim(MydrPedido("produto")), App_Path() & "Pedidositelog.dat")
 
                 Catch Ex As Exception
                     Call EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Atualização do Movimento do Pedido: " & Trim(NúmeroDoPedido) & ", Produto: " & Trim(MydrPedido("produto")) & " " & Err.Description, "", "", MailPriority.High, "", "")
                     mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Durante Atualização do Movimento, Pedido: " & Trim(NúmeroDoPedido) & ", Produto: " & Trim(MydrPedido("produto")) & " " & Err.Description & vbCrLf
                     MeuLog.log(Now() & " - *** Ocorreram Erros Durante Atualização do Movimento, Pedido: " & Trim(NúmeroDoPedido) & ", Produto: " & Trim(MydrPedido("produto")) & " " & Err.Description, App_Path() & "Pedidositelog.dat")
+                    ws_erro = 1
                 Finally
-                    mensagens.Text = mensagens.Text & Now() & " - Movimento Atualizado " & NúmeroDoPedido & " Produto: " & Trim(MydrPedido("produto")) & vbCrLf
-                    MeuLog.log(Now() & " - Movimento Atualizado " & NúmeroDoPedido & " Produto: " & Trim(MydrPedido("produto")), App_Path() & "Pedidositelog.dat")
-                    ws_erro = 0
                     If ConexaoMovto.State = ConnectionState.Open Then
                         ConexaoMovto.Close()
                     End If

@@ -67,8 +67,7 @@ Partial Public Class PedidoSiteServer
                     Try
                         OctopusServer.setPrice(BLL.PedidoSite.WebserviceToken, MyDr.Item("estoque_codigo"), MyDr.Item("estoque_promocao"), 1)
                         ' Set only after setPrice returns, so it names the last product the
-                        ' service accepted. The error reports and the summary use that code, not
-                        ' the failing one.
+                        ' service accepted. The summary and the query error report use that code.
                         ws_CódigoAlterado = MyDr.Item("estoque_codigo")
 
                         x += 1
@@ -77,9 +76,9 @@ Partial Public Class PedidoSiteServer
                         mensagens.Text = mensagens.Text & Now() & " - " & "Atualização de Preços MiviRio, Produto Não Alterado: " & MyDr.Item("estoque_codigo") & vbCrLf
                         MeuLog.log((Now() & " - " & "Atualização de Preços MiviRio, Produto Não Alterado: " & MyDr.Item("estoque_codigo")), (App_Path() & "Pedidositelog.dat"))
                         ProdutosNãoAlterados &= MyDr.Item("estoque_codigo") & vbCrLf
-                        EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Alteração de Preços da MiviRio, Produto: " & ws_CódigoAlterado & " - " & Err.Description, " ", "", MailPriority.High, "", "")
-                        mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da miviRio, Produto: " & ws_CódigoAlterado & ". " & Err.Description & vbCrLf
-                        MeuLog.log((Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da miviRio, Produto: " & ws_CódigoAlterado & ". " & Err.Description), (App_Path() & "Pedidositelog.dat"))
+                        EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Alteração de Preços da MiviRio, Produto: " & MyDr.Item("estoque_codigo") & " - " & Err.Description, " ", "", MailPriority.High, "", "")
+                        mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da miviRio, Produto: " & MyDr.Item("estoque_codigo") & ". " & Err.Description & vbCrLf
+                        MeuLog.log((Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da miviRio, Produto: " & MyDr.Item("estoque_codigo") & ". " & Err.Description), (App_Path() & "Pedidositelog.dat"))
                     End Try
 
                     ' Counts every row read, accepted or not. x counts only accepted ones, so the
@@ -129,6 +128,7 @@ Partial Public Class PedidoSiteServer
     ''' </summary>
     Private Sub GravarEstoque()
         Dim Lidos As Integer
+        Dim Produto As Object = ""
         Try
 
             ConexaoGarmevio = New OleDb.OleDbConnection(connectionStringGarmevio)
@@ -151,6 +151,7 @@ Partial Public Class PedidoSiteServer
                 If ConexaoEstoque.State = ConnectionState.Closed Then ConexaoEstoque.Open()
 
                 While MyDr.Read()
+                    Produto = MyDr.Item("estoque_codigo")
 
                     ' Only atual carries the stock; the other three columns are always '0'.
                     ' Nothing checks for an existing row for the product and day, so a second run
@@ -185,9 +186,9 @@ Partial Public Class PedidoSiteServer
                 End While
 
             Catch ex As Exception
-                EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Gravação do Estoque do Produto: " & MyDr.Item("estoque_codigo") & " - " & Err.Description, " ", "", MailPriority.High, "", "")
-                mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque do Produto: " & MyDr.Item("estoque_codigo") & ". " & Err.Description & vbCrLf
-                MeuLog.log((Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque do Produto: " & MyDr.Item("estoque_codigo") & ". " & Err.Description), (App_Path() & "Pedidositelog.dat"))
+                EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Gravação do Estoque do Produto: " & Produto & " - " & Err.Description, " ", "", MailPriority.High, "", "")
+                mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque do Produto: " & Produto & ". " & Err.Description & vbCrLf
+                MeuLog.log((Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque do Produto: " & Produto & ". " & Err.Description), (App_Path() & "Pedidositelog.dat"))
             Finally
                 ws_PreçoTérmino = FormatDateTime(Today.Date, DateFormat.GeneralDate)
                 ' Sent from the Finally, so the count arrives even when the run stopped early.

@@ -179,6 +179,7 @@ pulardescontoefrete:
     ''' </summary>
     Private Sub VerificarItensNosKits()
         LeuKit = False
+        ws_erro = 0
         For i As Int32 = 0 To PedidoModel.ModelItensDoPedido.Count - 1
             MySql = " select * from Kitsitens where codpro = ?"
             cmd = New OleDbCommand(MySql, ConexaoPedidos)
@@ -199,7 +200,6 @@ pulardescontoefrete:
             Finally
                 If MyDrKits IsNot Nothing Then MyDrKits.Close()
                 MyDrKits = Nothing
-                ws_erro = 0
             End Try
         Next
     End Sub

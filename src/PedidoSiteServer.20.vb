@@ -199,7 +199,7 @@ Partial Public Class PedidoSiteServer
 
         MeuLog.log(Now + " - Verificação de Kits Concluido.", App_Path() + "Pedidositelog.dat")
         MeuLog.log(" ", App_Path() + "Pedidositelog.dat")
-        MyDrKitsItens.Close()
+        If MyDrKitsItens IsNot Nothing Then MyDrKitsItens.Close()
         MyDrKits.Close()
         If ConexaoGarmevio.State = ConnectionState.Open Then ConexaoGarmevio.Close()
         If ConexaoPedidos.State = ConnectionState.Open Then ConexaoPedidos.Close()
@@ -230,11 +230,11 @@ Partial Public Class PedidoSiteServer
             If ConexaoPedidos.State = ConnectionState.Closed Then cmd.Connection.Open()
             cmd.CommandTimeout = 0
             cmd.ExecuteNonQuery()
+            MsgBox("Número do Pedido LojComm, Atualizado.")
 
         Catch ex As Exception
             MsgBox("Erro Durante Atualização do Status do Último Pedido Lojcomm. ")
         Finally
-            MsgBox("Número do Pedido LojComm, Atualizado.")
             ConexaoPedidos.Close()
         End Try
 
@@ -274,10 +274,11 @@ Partial Public Class PedidoSiteServer
             cmd.CommandTimeout = 0
             MyDr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             ' When pedidos is empty, max returns null. Any error here is discarded and the box
-            ' keeps its previous text.
+            ' keeps its previous text; the connection is closed either way.
             If MyDr.Read Then Me.PedidoLojComm.Text = MyDr("máximo")
-            ConexaoPedidos.Close()
         Catch ex As Exception
+        Finally
+            ConexaoPedidos.Close()
         End Try
 
     End Sub

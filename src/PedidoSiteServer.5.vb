@@ -80,11 +80,13 @@ Partial Public Class PedidoSiteServer
             mensagens.Text = mensagens.Text & Now & " - " & "*** Erro - Verificar_Pedido_Site do Pedido: " & PedidoModel.número & " " & Err.Description & vbCrLf
             MeuLog.log(Now & " - " & "*** Erro - Verificar_Pedido_Site do Pedido: " & PedidoModel.número & " " & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
-            ' Closing the reader also closes the connection, through CloseConnection.
-            If ConexaoPedidos.State = ConnectionState.Open Then
+            ' Closing the reader also closes the first connection, through CloseConnection.
+            ' ConexaoPedidos is then the second connection, or the first when no reader was made.
+            If MyDr IsNot Nothing Then
                 MyDr.Close()
                 MyDr = Nothing
             End If
+            If ConexaoPedidos.State = ConnectionState.Open Then ConexaoPedidos.Close()
         End Try
     End Sub
 

@@ -35,9 +35,10 @@ Partial Public Class PedidoSiteServer
 
             For i = 0 To PedidoModel.ModelItensDoPedido.Count - 1
                 ' These are zeroed first so that a freight line, or an item whose lookup fails, is
-                ' saved with 0 stock and 0 shortage.
+                ' saved with 0 stock, 0 shortage and 0 cost.
                 PedidoModel.ModelItensDoPedido(i).EstoqueGarmevio = 0
                 PedidoModel.ModelItensDoPedido(i).EstoqueFalta = 0
+                ws_custoMédio = 0
                 ' Freight lines skip the stock lookup here and the operation checks below, and go
                 ' straight to the insert.
                 If PedidoModel.ModelItensDoPedido(i).Descrição = "Frete" Then
@@ -206,8 +207,8 @@ gravaritem:
                 ' This list must follow the placeholder order of the insert above, skipping the
                 ' columns written as literals. lançamento is the 1-based item position. The
                 ' product is cut to 5 characters, Descrição to 65, obs to 250 and Fone2 to 20.
-                ' Freight always gets cost "0". Other items get ws_custoMédio as it stands after
-                ' the most recent product read.
+                ' Freight always gets cost "0". Other items get ws_custoMédio from their own
+                ' product read, or 0 when it found nothing.
                 AdicionarParametros(cmd, CStr(PedidoModel.número), CStr(i + 1), Mid(PedidoModel.ModelItensDoPedido(i).produto, 1, 5), Mid(PedidoModel.ModelItensDoPedido(i).Descrição, 1, 65),
                     PedidoModel.referência, CStr(ws_CódigoCliente), CStr(PedidoModel.vendedor), CStr(PedidoModel.ModelItensDoPedido(i).qte),
                     TrocaVirgula(CStr(PedidoModel.ModelItensDoPedido(i).valor)),
