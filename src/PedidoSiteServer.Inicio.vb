@@ -17,7 +17,7 @@ Partial Public Class PedidoSiteServer
         e.Cancel = True
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub PedidoSiteServer_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim Instancia As Boolean
 

@@ -194,7 +194,7 @@ Partial Public Class PedidoSiteServer
         End Try
     End Sub
 
-    Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Monitorar.Click
+    Private Sub Monitorar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Monitorar.Click
         MeuLog.log(" ", App_Path() & "Pedidositelog.dat")
         mensagens.Text = mensagens.Text & Now & " - Iniciando Monitoramento. " & vbCrLf
         MeuLog.log(Now & " - Iniciando Monitoramento. ", App_Path() & "Pedidositelog.dat")
@@ -211,7 +211,7 @@ Partial Public Class PedidoSiteServer
         ToolStripProgressBar1.Maximum = 100
     End Sub
 
-    Private Sub ToolStripButton5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Sair.Click 'sair
+    Private Sub Sair_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Sair.Click
         MeuLog.log(String.Format(Now & " - Encerrando PedidoSiteServer"), App_Path() & "Pedidositelog.dat")
         ' Dispose is followed by End, which stops the process at once; nothing after it runs.
         Me.Dispose()

@@ -206,7 +206,7 @@ Partial Public Class PedidoSiteServer
 
     End Sub
 
-    Private Sub AlterarpreçosGeral_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AtualizarPreçosGeral.Click
+    Private Sub AtualizarPreçosGeral_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AtualizarPreçosGeral.Click
 
         ' The full price update can take a long time, so it only runs after the operator confirms.
         If MsgBox("Atenção!! Esta Rotina Atualiza Todos os Preços do Site, e Poderá Levar Muito Tempo, Confirma ?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then
@@ -245,7 +245,7 @@ Partial Public Class PedidoSiteServer
     ''' monitoring runs, and stop and pause are enabled. Timer1 drives the run and Timer3 is
     ''' switched off.
     ''' </summary>
-    Private Sub ToolStripButton1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Reativar.Click
+    Private Sub Reativar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Reativar.Click
 
         Me.mensagens.Text = Me.mensagens.Text + Now + " - Reiniciando Monitoramento, Pedido LojComm: " + Me.PedidoLojComm.Text + " Pedido Loja2: " + Me.PedidoLoja2.Text + vbCrLf
         MeuLog.log(Now + " - Reiniciando Monitoramento, Pedido LojComm: " + Me.PedidoLojComm.Text + " Pedido Loja2: " + Me.PedidoLoja2.Text, App_Path() + "Pedidositelog.dat")

@@ -1,8 +1,8 @@
-' Substituto de System.Diagnostics.Process para a verificação de instância única do Form1_Load.
-' No Mono os outros processos do Mono se chamam "mono-sgen" e só o próprio processo tem o nome do
-' programa, então a verificação nunca acharia a outra instância. Aqui o nome de cada processo é o
-' do programa que ele executa, lido de /proc/<pid>/cmdline: o .exe que o Mono roda, ou o binário.
-' Só os membros que o Form1_Load chama.
+' Substituto de System.Diagnostics.Process para a verificação de instância única do
+' PedidoSiteServer_Load. No Mono os outros processos do Mono se chamam "mono-sgen" e só o próprio
+' processo tem o nome do programa, então a verificação nunca acharia a outra instância. Aqui o nome
+' de cada processo é o do programa que ele executa, lido de /proc/<pid>/cmdline: o .exe que o Mono
+' roda, ou o binário. Só os membros que o PedidoSiteServer_Load chama.
 Imports System.IO
 
 Namespace Global.System.Diagnostics
