@@ -27,7 +27,7 @@ Partial Public Class PedidoSiteServer
         Dim _ModelCliente As New Model.Clientes
         Dim ws_cnpj As String = ""
         ' Como não sabemos se o cnpj/cpf vem formatado com pontos e traços ou apenas números precisamos conferir aqui primeiro
-        _ModelCliente = _ClienteDAL.ConsultarMovimentoPorNumDoc(CGCCpf)
+        _ModelCliente = _ClienteDAL.ConsultarPorCgcCpf(CGCCpf)
         If _ModelCliente Is Nothing Then
             ' Fewer than 12 characters is taken as a CPF and masked 3.3.3-2; for example,
             ' 12345678901 becomes 123.456.789-01. Anything longer is masked as a CNPJ 2.3.3/4-2;
@@ -39,7 +39,7 @@ Partial Public Class PedidoSiteServer
                 ws_cnpj = Mid(CGCCpf, 1, 2) & "." & Mid(CGCCpf, 3, 3) & "." & Mid(CGCCpf, 6, 3) & "/" & Mid(CGCCpf, 9, 4) & "-" & Mid(CGCCpf, 13, 2)
             End If
             MySql = "select * from clientes where cgccpf='" & ws_cnpj & "'"
-            _ModelCliente = _ClienteDAL.ConsultarMovimentoPorNumDoc(ws_cnpj)
+            _ModelCliente = _ClienteDAL.ConsultarPorCgcCpf(ws_cnpj)
         End If
 
         ' caso não exista, cadastrar o cliente

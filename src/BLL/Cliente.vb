@@ -8,7 +8,7 @@ Namespace Global.BLL.BLL
         ''' O cliente de clientes (emp01) cujo cgccpf é exatamente o texto dado, lido pela conexão
         ''' ConexaoGarmevio do programa, ou Nothing quando não há.
         ''' </summary>
-        Public Function ConsultarMovimentoPorNumDoc(ByVal cgcCpf As String) As Model.Clientes
+        Public Function ConsultarPorCgcCpf(ByVal cgcCpf As String) As Model.Clientes
             Dim conexao As OleDbConnection = Global.PedidoSiteServer.PedidoSiteServerMódulo.ConexaoGarmevio
             Dim comando As New OleDbCommand(" select codigocliente,razaosocial,email from clientes where cgccpf = ?", conexao)
             comando.Parameters.AddWithValue("?", cgcCpf)
