@@ -1,14 +1,7 @@
-Imports gendocFacil
 Imports System.Data.OleDb
 Imports System.Net.Mail
-Imports Model.Enumeracao
 Partial Public Class PedidoSiteServer
     Inherits System.Windows.Forms.Form
-
-#Region " Código gerado pelo Windows Form Designer "
-
-#End Region
-
 
     ''' <summary>
     ''' Recalculates the stock of each active kit from its components, then sends it to the site and

@@ -2,7 +2,6 @@ Imports System.Data.OleDb
 Imports System.Net.Mail
 Imports System.Windows.Forms.VisualStyles.VisualStyleElement.Menu
 Imports Model
-Imports BLL.DAL
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class PedidoSiteServer
