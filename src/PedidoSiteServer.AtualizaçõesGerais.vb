@@ -252,7 +252,7 @@ Partial Public Class PedidoSiteServer
             MeuLog.log(Now & " - *** Ocorreram Erros Durante Atualização de Estoque do Produto: " & Produto & " " & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
             If MyDr IsNot Nothing Then MyDr.Close() : MyDr = Nothing
-            MeuLog.log(String.Format(Now & " - Encerrando Atualização de Estoque"), App_Path() & "EstoqueGeral.dat")
+            MeuLog.log(Now & " - Encerrando Atualização de Estoque", App_Path() & "EstoqueGeral.dat")
             MeuLog.log(MSai, App_Path() & "EstoqueGeral.dat")
             EnviarEmail(" ", "Mivirio - Atualização de Estoque Concluída, Foram Lidos " & Registros & " Registros. ", " ", "", System.Net.Mail.MailPriority.High, "", "")
             mensagens.Text = mensagens.Text & Now & " - Atualização de Estoque Conclúida, Foram Lidos " & Registros & " Registros. " & Now() & vbCrLf

@@ -213,18 +213,18 @@ gravaritem:
                     PedidoModel.referência, CStr(ws_CódigoCliente), CStr(PedidoModel.vendedor), CStr(PedidoModel.ModelItensDoPedido(i).qte),
                     TrocaVirgula(CStr(PedidoModel.ModelItensDoPedido(i).valor)),
                     If(PedidoModel.ModelItensDoPedido(i).Descrição = "Frete", "0", TrocaVirgula(CStr(ws_custoMédio))),
-                    CStr(PedidoModel.data), CStr(ws_FormaPagto), CStr(PedidoModel.Operação),
-                    CStr(PedidoModel.hora), PedidoModel.nome, CStr(PedidoModel.Transporte), CStr(PedidoModel.Condição),
+                    CStr(PedidoModel.data), CStr(ws_FormaPagto), PedidoModel.Operação,
+                    PedidoModel.hora, PedidoModel.nome, PedidoModel.Transporte, PedidoModel.Condição,
                     Mid(PedidoModel.obs.ToString, 1, 250), PedidoModel.SeuPedido, PedidoModel.flag,
                     CStr(PedidoModel.PerIcms), CStr(PedidoModel.ValIcms), CStr(PedidoModel.PerIpi), CStr(PedidoModel.ValIpi), CStr(DataEntrega),
                     CStr(PedidoModel.Parcelas), PedidoModel.Situação, PedidoModel.Anotações & " ", PedidoModel.EndEntrega.ToString,
                     TrocaVirgula(CStr(PedidoModel.ModelItensDoPedido(i).EstoqueGarmevio)), CStr(PedidoModel.ModelItensDoPedido(i).EstoqueFalta),
-                    CStr(PedidoModel.NomeEntrega), CStr(PedidoModel.RgEntrega), CStr(PedidoModel.CPFEntrega), PedidoModel.RuaEntrega,
-                    CStr(PedidoModel.NumeroEntrega), PedidoModel.ComplementoEntrega, PedidoModel.CidadeEntrega, PedidoModel.BairroEntrega,
+                    PedidoModel.NomeEntrega, PedidoModel.RgEntrega, PedidoModel.CPFEntrega, PedidoModel.RuaEntrega,
+                    PedidoModel.NumeroEntrega, PedidoModel.ComplementoEntrega, PedidoModel.CidadeEntrega, PedidoModel.BairroEntrega,
                     PedidoModel.CepEntrega, PedidoModel.EstadoEntrega, PedidoModel.Requisição, CStr(PedidoModel.DataAlteração),
-                    PedidoModel.TipoPagamento, PedidoModel.EtiquetaCorreio, CStr(PedidoModel.Lote), PedidoModel.email, Mid(PedidoModel.Fone2, 1, 20),
-                    CStr(PedidoModel.ModelItensDoPedido(i).Linha), CStr(PedidoModel.ModelItensDoPedido(i).Setor), CStr(PedidoModel.ModelItensDoPedido(i).Marca),
-                    CStr(PedidoModel.ModelItensDoPedido(i).NomeLocal), CodSit)
+                    PedidoModel.TipoPagamento, PedidoModel.EtiquetaCorreio, PedidoModel.Lote, PedidoModel.email, Mid(PedidoModel.Fone2, 1, 20),
+                    PedidoModel.ModelItensDoPedido(i).Linha, PedidoModel.ModelItensDoPedido(i).Setor, PedidoModel.ModelItensDoPedido(i).Marca,
+                    PedidoModel.ModelItensDoPedido(i).NomeLocal, CodSit)
 
                 ' ConexaoPedidos is opened for each item and closed in the Finally below, so every
                 ' insert starts from a closed connection.
@@ -380,10 +380,10 @@ gravaritem:
                         ' on the new item.
                         AdicionarParametros(cmd4, CStr(PedidoModel.número), CStr(PedidoModel.ModelItensDoPedido.Count), codpromo, "** BRINDE " & nome, CStr(ws_CódigoCliente),
                             CStr(PedidoModel.vendedor), CStr(qtde), CStr(PedidoModel.data),
-                            FormatDateTime(Date.Now, DateFormat.LongTime), CStr(PedidoModel.nome), CStr(PedidoModel.Transporte), CStr(PedidoModel.obs),
-                            CStr(PedidoModel.data), CStr(PedidoModel.Situação),
-                            CStr(PedidoModel.Anotações), CStr(PedidoModel.EndEntrega.ToString), CStr(PedidoModel.NomeEntrega),
-                            CStr(PedidoModel.RuaEntrega), CStr(PedidoModel.NumeroEntrega), CStr(PedidoModel.ComplementoEntrega), CStr(PedidoModel.CidadeEntrega), CStr(PedidoModel.BairroEntrega), CStr(PedidoModel.CepEntrega), CStr(PedidoModel.EstadoEntrega),
+                            FormatDateTime(Date.Now, DateFormat.LongTime), PedidoModel.nome, PedidoModel.Transporte, PedidoModel.obs,
+                            CStr(PedidoModel.data), PedidoModel.Situação,
+                            PedidoModel.Anotações, PedidoModel.EndEntrega.ToString, PedidoModel.NomeEntrega,
+                            PedidoModel.RuaEntrega, PedidoModel.NumeroEntrega, PedidoModel.ComplementoEntrega, PedidoModel.CidadeEntrega, PedidoModel.BairroEntrega, PedidoModel.CepEntrega, PedidoModel.EstadoEntrega,
                             PedidoModel.email, Mid(PedidoModel.Fone2, 1, 20) & " ", CStr(PedidoModel.data))
                         If ConexaoPedidos.State = ConnectionState.Closed Then
                             ConexaoPedidos.Open()
@@ -436,10 +436,10 @@ gravaritem:
                         cmd4 = New OleDb.OleDbCommand(MySql, ConexaoPedidos)
                         AdicionarParametros(cmd4, CStr(PedidoModel.número), CStr(PedidoModel.ModelItensDoPedido.Count), codpromo, "** BRINDE(v) " & nome, CStr(ws_CódigoCliente),
                             CStr(PedidoModel.vendedor), CStr(qtde), CStr(PedidoModel.data),
-                            FormatDateTime(Date.Now, DateFormat.LongTime), CStr(PedidoModel.nome), CStr(PedidoModel.Transporte), CStr(PedidoModel.obs),
-                            CStr(PedidoModel.data), CStr(PedidoModel.Situação),
-                            CStr(PedidoModel.Anotações), CStr(PedidoModel.EndEntrega.ToString), CStr(PedidoModel.NomeEntrega),
-                            CStr(PedidoModel.RuaEntrega), CStr(PedidoModel.NumeroEntrega), CStr(PedidoModel.ComplementoEntrega), CStr(PedidoModel.CidadeEntrega), CStr(PedidoModel.BairroEntrega), CStr(PedidoModel.CepEntrega), CStr(PedidoModel.EstadoEntrega),
+                            FormatDateTime(Date.Now, DateFormat.LongTime), PedidoModel.nome, PedidoModel.Transporte, PedidoModel.obs,
+                            CStr(PedidoModel.data), PedidoModel.Situação,
+                            PedidoModel.Anotações, PedidoModel.EndEntrega.ToString, PedidoModel.NomeEntrega,
+                            PedidoModel.RuaEntrega, PedidoModel.NumeroEntrega, PedidoModel.ComplementoEntrega, PedidoModel.CidadeEntrega, PedidoModel.BairroEntrega, PedidoModel.CepEntrega, PedidoModel.EstadoEntrega,
                             PedidoModel.email, Mid(PedidoModel.Fone2, 1, 20))
                         If ConexaoPedidos.State = ConnectionState.Closed Then
                             ConexaoPedidos.Open()

@@ -29,10 +29,10 @@ Partial Public Class PedidoSiteServer
         ' DatadeEntrega, and last the correio label. Pagto fills both FormaPagto and Condição
         ' here. CStr writes dates and decimals in the current culture's format, so the database
         ' must accept that format.
-        AdicionarParametros(cmd, PedidoModel.número, PedidoModel.lançamento, CStr(Mid(PedidoModel.produto, 1, 5)), CStr(PedidoModel.referência), _
+        AdicionarParametros(cmd, PedidoModel.número, PedidoModel.lançamento, Mid(PedidoModel.produto, 1, 5), PedidoModel.referência, _
             ws_CódigoCliente, PedidoModel.vendedor, CStr(ws_QteItens), CStr(PedidoModel.TotalDoPedido), CStr(PedidoModel.desconto), _
-            CStr(PedidoModel.custo), CStr(Today), PedidoModel.Pagto, PedidoModel.Operação, CStr(PedidoModel.hora), UCase(PedidoModel.nome), _
-            PedidoModel.Transporte, PedidoModel.Pagto, PedidoModel.obs.ToString & " ", CStr(PedidoModel.SeuPedido), CStr(PedidoModel.flag), _
+            CStr(PedidoModel.custo), CStr(Today), PedidoModel.Pagto, PedidoModel.Operação, PedidoModel.hora, UCase(PedidoModel.nome), _
+            PedidoModel.Transporte, PedidoModel.Pagto, PedidoModel.obs.ToString & " ", PedidoModel.SeuPedido, PedidoModel.flag, _
             CStr(PedidoModel.PerIcms), CStr(PedidoModel.ValIcms), CStr(PedidoModel.PerIpi), CStr(PedidoModel.ValIpi), CStr(PedidoModel.DatadeEntrega), _
             PedidoModel.EtiquetaCorreio & " ")
         ' A failure is only mailed, logged and flagged in ws_erro = 1. The item, discount and
@@ -45,9 +45,9 @@ Partial Public Class PedidoSiteServer
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             ws_erro = 1
-            EnviarEmail(" ", "Lojcomm - Ocorreram Erros Durante Inclusão do Pedido no Garmevio ( Header ) : " & PróximoPedido.Text & " " & [Err].Description, " ", " ", MailPriority.High, "", "")
-            mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Durante Inclusão do Pedido no Garmevio( Header ) : " & PróximoPedido.Text & [Err].Description & vbCrLf
-            log(Now() & " - *** Ocorreram Erros Durante Inclusão do Pedido no Garmevio( Header ) : " & PróximoPedido.Text & [Err].Description, App_Path() & "Pedidositelog.dat")
+            EnviarEmail(" ", "Lojcomm - Ocorreram Erros Durante Inclusão do Pedido no Garmevio ( Header ) : " & PróximoPedido.Text & " " & Err.Description, " ", " ", MailPriority.High, "", "")
+            mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Durante Inclusão do Pedido no Garmevio( Header ) : " & PróximoPedido.Text & Err.Description & vbCrLf
+            log(Now() & " - *** Ocorreram Erros Durante Inclusão do Pedido no Garmevio( Header ) : " & PróximoPedido.Text & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
             ' The connection is closed after every single insert, whether it succeeded or failed,
             ' and the next insert opens it again.
@@ -68,19 +68,19 @@ Partial Public Class PedidoSiteServer
             MySql = MySql & "'0','0','0','0','0','00',' ',' ')"
             Try
                 cmd = New OleDbCommand(MySql, ConexaoGarmevio)
-                AdicionarParametros(cmd, PedidoModel.número, i + 1, CStr(Mid(PedidoModel.ModelItensDoPedido.Item(i).produto, 1, 5)), CStr(PedidoModel.referência), _
+                AdicionarParametros(cmd, PedidoModel.número, i + 1, Mid(PedidoModel.ModelItensDoPedido.Item(i).produto, 1, 5), PedidoModel.referência, _
                     ws_CódigoCliente, PedidoModel.vendedor, CStr(PedidoModel.ModelItensDoPedido.Item(i).qte), CStr(PedidoModel.ModelItensDoPedido.Item(i).valor), _
-                    CStr(PedidoModel.custo), CStr(Today), ws_FormaPagto, PedidoModel.Operação, CStr(PedidoModel.hora), UCase(PedidoModel.nome), _
-                    PedidoModel.Transporte, PedidoModel.Condição, PedidoModel.obs.ToString, CStr(PedidoModel.SeuPedido), CStr(PedidoModel.flag), _
+                    CStr(PedidoModel.custo), CStr(Today), ws_FormaPagto, PedidoModel.Operação, PedidoModel.hora, UCase(PedidoModel.nome), _
+                    PedidoModel.Transporte, PedidoModel.Condição, PedidoModel.obs.ToString, PedidoModel.SeuPedido, PedidoModel.flag, _
                     CStr(PedidoModel.PerIcms), CStr(PedidoModel.ValIcms), CStr(PedidoModel.PerIpi), CStr(PedidoModel.ValIpi), CStr(PedidoModel.DatadeEntrega))
                 If ConexaoGarmevio.State = ConnectionState.Closed Then cmd.Connection.Open()
                 cmd.CommandTimeout = 0
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
                 ws_erro = 1
-                EnviarEmail(" ", "Lojcomm - Ocorreram Erros Durante Inclusão do Pedido no Garmevio: " & PróximoPedido.Text & ", Item " & i & " " & [Err].Description, " ", "", MailPriority.High, "", "")
-                mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Durante Inclusão do Pedido no Garmevio: " & PróximoPedido.Text & ", Item " & i & " " & [Err].Description & vbCrLf
-                log(Now() & " - *** Ocorreram Erros Durante Inclusão do Pedido no Garmevio: " & PróximoPedido.Text & ", Item " & i & " " & [Err].Description, App_Path() & "Pedidositelog.dat")
+                EnviarEmail(" ", "Lojcomm - Ocorreram Erros Durante Inclusão do Pedido no Garmevio: " & PróximoPedido.Text & ", Item " & i & " " & Err.Description, " ", "", MailPriority.High, "", "")
+                mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Durante Inclusão do Pedido no Garmevio: " & PróximoPedido.Text & ", Item " & i & " " & Err.Description & vbCrLf
+                log(Now() & " - *** Ocorreram Erros Durante Inclusão do Pedido no Garmevio: " & PróximoPedido.Text & ", Item " & i & " " & Err.Description, App_Path() & "Pedidositelog.dat")
             Finally
                 If ConexaoGarmevio.State = ConnectionState.Open Then ConexaoGarmevio.Close()
             End Try
@@ -101,19 +101,19 @@ Partial Public Class PedidoSiteServer
                 ' The discount line takes lançamento Count + 1, placing it after the last item.
                 ' The SQL fixes qte at '1' and valor at '0', so the amount goes only into the
                 ' desconto column.
-                AdicionarParametros(cmd, PedidoModel.número, PedidoModel.ModelItensDoPedido.Count + 1, CódigoDesconto, CStr(PedidoModel.referência), _
+                AdicionarParametros(cmd, PedidoModel.número, PedidoModel.ModelItensDoPedido.Count + 1, CódigoDesconto, PedidoModel.referência, _
                     ws_CódigoCliente, PedidoModel.vendedor, CStr(PedidoModel.desconto), _
-                    CStr(PedidoModel.custo), CStr(Today), ws_FormaPagto, PedidoModel.Operação, CStr(PedidoModel.hora), UCase(PedidoModel.nome), _
-                    PedidoModel.Transporte, PedidoModel.Condição, PedidoModel.obs.ToString, CStr(PedidoModel.SeuPedido), CStr(PedidoModel.flag), _
+                    CStr(PedidoModel.custo), CStr(Today), ws_FormaPagto, PedidoModel.Operação, PedidoModel.hora, UCase(PedidoModel.nome), _
+                    PedidoModel.Transporte, PedidoModel.Condição, PedidoModel.obs.ToString, PedidoModel.SeuPedido, PedidoModel.flag, _
                     CStr(PedidoModel.PerIcms), CStr(PedidoModel.ValIcms), CStr(PedidoModel.PerIpi), CStr(PedidoModel.ValIpi), CStr(PedidoModel.DatadeEntrega))
                 If ConexaoGarmevio.State = ConnectionState.Closed Then cmd.Connection.Open()
                 cmd.CommandTimeout = 0
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
                 ws_erro = 1
-                EnviarEmail(" ", "Lojcomm - Ocorreram Erros Durante Inclusão do Desconto no Pedido no Garmevio: " & PróximoPedido.Text & " " & [Err].Description, " ", "", MailPriority.High, "", "")
-                mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Durante Inclusão do Desconto no Pedido no Garmevio: " & PróximoPedido.Text & " " & [Err].Description & vbCrLf
-                log(Now() & " - *** Ocorreram Erros Durante Inclusão do Desconto no Pedido no Garmevio: " & PróximoPedido.Text & " " & [Err].Description, App_Path() & "Pedidositelog.dat")
+                EnviarEmail(" ", "Lojcomm - Ocorreram Erros Durante Inclusão do Desconto no Pedido no Garmevio: " & PróximoPedido.Text & " " & Err.Description, " ", "", MailPriority.High, "", "")
+                mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Durante Inclusão do Desconto no Pedido no Garmevio: " & PróximoPedido.Text & " " & Err.Description & vbCrLf
+                log(Now() & " - *** Ocorreram Erros Durante Inclusão do Desconto no Pedido no Garmevio: " & PróximoPedido.Text & " " & Err.Description, App_Path() & "Pedidositelog.dat")
             Finally
                 If ConexaoGarmevio.State = ConnectionState.Open Then ConexaoGarmevio.Close()
             End Try
@@ -126,13 +126,13 @@ Partial Public Class PedidoSiteServer
         Dim ValorPrest As Decimal = CDec(FormatNumber((PedidoModel.TotalDoPedido / PedidoModel.Parcelas), 2))
         Dim ValorTotalParcelas As Decimal = 0
         ConexaoReceber = New OleDbConnection(connectionStringGarmevio)
-        For i As Integer = 1 To CInt(PedidoModel.Parcelas)
+        For i As Integer = 1 To PedidoModel.Parcelas
             ValorTotalParcelas = ValorTotalParcelas + ValorPrest
             ' When the running sum of rounded instalments passes the total, the instalment is cut
             ' by the excess, and the last one takes what is left. Example: 6 × 16.67 = 100.02, so
             ' the sixth becomes 16.67 + 100 − 100.02 = 16.65; 3 × 33.33 = 99.99 makes the third
             ' 33.34.
-            If ValorTotalParcelas > PedidoModel.TotalDoPedido OrElse i = CInt(PedidoModel.Parcelas) Then
+            If ValorTotalParcelas > PedidoModel.TotalDoPedido OrElse i = PedidoModel.Parcelas Then
                 ValorPrest = ValorPrest + PedidoModel.TotalDoPedido - ValorTotalParcelas
             End If
             ' Due dates count whole days, not months: the first is Today + 30 and each next one is
@@ -155,9 +155,9 @@ Partial Public Class PedidoSiteServer
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
                 ws_erro = 1
-                EnviarEmail(" ", "Lojcomm - Ocorreram Erros Durante Inclusão do Recebimento no Pedido no Garmevio: " & PróximoPedido.Text & " " & [Err].Description, " ", "", MailPriority.High, "", "")
-                mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Durante Inclusão do Recebimento no Pedido no Garmevio: " & PróximoPedido.Text & " " & [Err].Description & vbCrLf
-                log(Now() & " - *** Ocorreram Erros Durante Inclusão do Recebimento no Pedido no Garmevio: " & PróximoPedido.Text & " " & [Err].Description, App_Path() & "Pedidositelog.dat")
+                EnviarEmail(" ", "Lojcomm - Ocorreram Erros Durante Inclusão do Recebimento no Pedido no Garmevio: " & PróximoPedido.Text & " " & Err.Description, " ", "", MailPriority.High, "", "")
+                mensagens.Text = mensagens.Text & Now() & " - *** Ocorreram Erros Durante Inclusão do Recebimento no Pedido no Garmevio: " & PróximoPedido.Text & " " & Err.Description & vbCrLf
+                log(Now() & " - *** Ocorreram Erros Durante Inclusão do Recebimento no Pedido no Garmevio: " & PróximoPedido.Text & " " & Err.Description, App_Path() & "Pedidositelog.dat")
             Finally
                 If ConexaoReceber.State = ConnectionState.Open Then ConexaoReceber.Close()
             End Try

@@ -8,7 +8,7 @@ Partial Public Class PedidoSiteServer
 
 
     Private Sub GravarPedidoSite()
-        mensagens.Text = mensagens.Text & Now & " - Gravando Header de Pedido: " & PedidoModel.número & ". " + Chr(13) + Chr(10)
+        mensagens.Text = mensagens.Text & Now & " - Gravando Header de Pedido: " & PedidoModel.número & ". " + vbCrLf
         MeuLog.log(Now & " - Gravando Header de Pedido: " & PedidoModel.número & ". ", App_Path$() + "Pedidositelog.dat")
 
         Select Case UCase(PedidoModel.Pagto)
@@ -95,7 +95,7 @@ Partial Public Class PedidoSiteServer
         MySql = MySql & Replace(PedidoModel.EtiquetaCorreio, "'", "''") & "','" & Replace(PedidoModel.Lote, "'", "''") & "','" & Replace(PedidoModel.email, "'", "''") & "','" & Replace(Mid(PedidoModel.Fone2, 1, 20), "'", "''") & "',0,0,0,' ','" & CodSit & "')"
 
 
-        mensagens.Text = mensagens.Text & Now & " - Gravando Pedido " & PróximoPedido.Text & " " & PedidoModel.Situação & Chr(13) + Chr(10)
+        mensagens.Text = mensagens.Text & Now & " - Gravando Pedido " & PróximoPedido.Text & " " & PedidoModel.Situação & vbCrLf
         MeuLog.log(Now & " - Gravando Pedido " & PróximoPedido.Text & " " & PedidoModel.Situação, App_Path$() + "Pedidositelog.dat")
 
 
@@ -118,7 +118,7 @@ Partial Public Class PedidoSiteServer
             EnviarEmail(" ", "Lojcomm - Ocorreram Erros Durante Inclusão do Pedido no PedidoSite ( Header ): " & PróximoPedido.Text & Err.Description, " ", " ", System.Net.Mail.MailPriority.High, "", "")
 
 
-            mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Inclusão do Pedido no PedidoSite ( Header ): " & PróximoPedido.Text & ". " & Err.Description & Chr(13) + Chr(10)
+            mensagens.Text = mensagens.Text & Now & " - *** Ocorreram Erros Durante Inclusão do Pedido no PedidoSite ( Header ): " & PróximoPedido.Text & ". " & Err.Description & vbCrLf
             MeuLog.log(Now & " - *** Ocorreram Erros Durante Inclusão do Pedido no PedidoSite ( Header ): " & PróximoPedido.Text & ". " & Err.Description, App_Path$() + "Pedidositelog.dat")
 
             ws_erro = 1

@@ -109,7 +109,7 @@ Partial Public Class PedidoSiteServer
             If ws_erro = 0 Then
                 mensagens.Text = mensagens.Text & Now & " - Iniciando Atualização do Estoque do Pedido: " & PedidoModel.número & ". " & vbCrLf
                 log(Now & " - Iniciando Atualização do Estoque do Pedido: " & PedidoModel.número & ". ", App_Path() & "Pedidositelog.dat")
-                AtualizarEstoque(CInt(PedidoModel.número))
+                AtualizarEstoque(PedidoModel.número)
                 mensagens.Text = mensagens.Text & Now & " - Concluido Atualização do Estoque do Pedido: " & PedidoModel.número & ". " & vbCrLf
                 log(Now & " - Concluido Atualização do Estoque do Pedido: " & PedidoModel.número & ". ", App_Path() & "Pedidositelog.dat")
             End If

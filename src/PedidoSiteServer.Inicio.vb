@@ -21,7 +21,6 @@ Partial Public Class PedidoSiteServer
 
         Dim Instancia As Boolean
 
-        Instancia = System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName).Length > 1
         ' GetProcessesByName includes this process, so an upper bound above zero means another
         ' process with the same name is running, even one started from another folder.
         Instancia = System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName).GetUpperBound(0) > 0
@@ -45,7 +44,7 @@ Partial Public Class PedidoSiteServer
         mensagens.Text = Now & " - Iniciando Sistema..." + vbCrLf
 
         MeuLog.log(Now & " - Iniciando Sistema...", Me.App_Path + "Pedidositelog.dat")
-        MeuLog.log(String.Format(Now & " - Iniciando PedidoSiteServer"), Me.App_Path + "Pedidositelog.dat")
+        MeuLog.log(Now & " - Iniciando PedidoSiteServer", Me.App_Path + "Pedidositelog.dat")
 
         ' Only "N", trimmed and in any case, turns printing off. A missing or blank key leaves it
         ' on.

@@ -85,9 +85,9 @@ Partial Public Class PedidoSiteServer
         Verificar_Cliente(PedidoModel.ModelCliente.CgcCpf)
 
         log(Now & " - " & "Verificar Produtos... ", App_Path() + "Pedidositelog.dat")
-        Verificar_ProdutosSite(CInt(PedidoModel.número))
+        Verificar_ProdutosSite(PedidoModel.número)
 
-        Verificar_Produtos(CInt(PedidoModel.número))
+        Verificar_Produtos(PedidoModel.número)
         If PedidoComErro Then
             Cursor = Cursors.Default
             Parar.Enabled = True
@@ -98,7 +98,7 @@ Partial Public Class PedidoSiteServer
         End If
 
         If PedidoModel.Situação <> "CANCELADO" Then
-            VerificarPedidoGarmevio(CInt(PedidoModel.número))
+            VerificarPedidoGarmevio(PedidoModel.número)
         End If
         If Imprimir.Checked = True Then
             Try

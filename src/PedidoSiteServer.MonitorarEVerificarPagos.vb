@@ -46,7 +46,7 @@ Partial Public Class PedidoSiteServer
                 Try
                     ' The order number is trimmed and converted with CInt. A value that does not
                     ' convert lands in the catch below.
-                    PedidoModel = DirectCast(pedidoBll.LerXML(Ped.getOrder(BLL.PedidoSite.WebserviceToken, CInt(Trim(MyDr.Item("número"))))), Pedido)  'lê o pedido e atribui a classe
+                    PedidoModel = pedidoBll.LerXML(Ped.getOrder(BLL.PedidoSite.WebserviceToken, CInt(Trim(MyDr.Item("número")))))  'lê o pedido e atribui a classe
                     ' Only these two statuses are written back. Any other answer leaves the order
                     ' as EM ANÁLISE, so the next run picks it up again.
                     If Trim(PedidoModel.Situação) = "PAGO" Or Trim(PedidoModel.Situação) = "ENVIADO PARA TRANSPORTADORA" Then
@@ -121,8 +121,8 @@ Partial Public Class PedidoSiteServer
         Dim Dias As Integer
         ' The key "dd" only decides whether "boleto" is read. A missing or non-numeric "dd" reads
         ' as 0 through Val, and the count falls back to 3 days.
-        If Val(Fu_le_Meuini(("Geral"), ("dd"), 3)) > 0 Then
-            Dias = CInt(Val(Fu_le_Meuini(("Geral"), ("boleto"), 3)))
+        If Val(Fu_le_Meuini("Geral", "dd", 3)) > 0 Then
+            Dias = CInt(Val(Fu_le_Meuini("Geral", "boleto", 3)))
         Else
             Dias = 3   '3 dias
         End If
@@ -212,7 +212,7 @@ Partial Public Class PedidoSiteServer
     End Sub
 
     Private Sub Sair_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Sair.Click
-        MeuLog.log(String.Format(Now & " - Encerrando PedidoSiteServer"), App_Path() & "Pedidositelog.dat")
+        MeuLog.log(Now & " - Encerrando PedidoSiteServer", App_Path() & "Pedidositelog.dat")
         ' Dispose is followed by End, which stops the process at once; nothing after it runs.
         Me.Dispose()
         End  'finaliza o aplicativo
@@ -246,7 +246,7 @@ Partial Public Class PedidoSiteServer
                & " order by número"
         Conexao = New OleDbConnection(connectionStringGarmevio)
         cmd = New OleDbCommand(MySql, Conexao)
-        Dim Numped As String = "", UltimoSinc As String
+        Dim Numped As String = ""
         Try
             If Conexao.State = ConnectionState.Closed Then Conexao.Open()
             cmd.CommandTimeout = 0

@@ -206,7 +206,7 @@ Partial Public Class PedidoSiteServer
             Exit Sub
         End If
 
-        ATualizarPreçosNoSiteGeral("0", (0))
+        ATualizarPreçosNoSiteGeral("0", 0)
 
     End Sub
 

@@ -10,8 +10,8 @@ Partial Public Class PedidoSiteServer
     ''' </summary>
     Private Sub ATualizarPreçosNoSite(ByVal Codpro As String, ByVal Preço As Decimal)
         Dim x As Double
-        MeuLog.log(" ", (App_Path() & "Pedidositelog.dat"))
-        MeuLog.log((Now & " - Iniciando Atualização de Preços"), (App_Path() & "Pedidositelog.dat"))
+        MeuLog.log(" ", App_Path() & "Pedidositelog.dat")
+        MeuLog.log(Now & " - Iniciando Atualização de Preços", App_Path() & "Pedidositelog.dat")
         Dim y As Integer
         Dim Cliente As String
         Dim ProdutosNãoAlterados As String
@@ -28,7 +28,7 @@ Partial Public Class PedidoSiteServer
         If Not IsDate(Fu_le_Meuini("Geral", "Precos", 20)) Then
             EnviarEmail(" ", "Mivirio - Data Para Alteração de Preços, Inválida em Pedidos.ini, Favor Verificar. " & Err.Description, " ", "", MailPriority.High, "", "")
             mensagens.Text = mensagens.Text & Now & " - Data Para Alteração de Preços, Inválida em Pedidos.ini, Favor Verificar. " & Err.Description & vbCrLf
-            MeuLog.log((Now & " - Data Para Alteração de Preços, Inválida em Pedidos.ini, Favor Verificar. " & Err.Description), (App_Path() & "Pedidositelog.dat"))
+            MeuLog.log(Now & " - Data Para Alteração de Preços, Inválida em Pedidos.ini, Favor Verificar. " & Err.Description, App_Path() & "Pedidositelog.dat")
             Exit Sub
         End If
 
@@ -74,11 +74,11 @@ Partial Public Class PedidoSiteServer
 
                     Catch exa As Exception
                         mensagens.Text = mensagens.Text & Now() & " - " & "Atualização de Preços MiviRio, Produto Não Alterado: " & MyDr.Item("estoque_codigo") & vbCrLf
-                        MeuLog.log((Now() & " - " & "Atualização de Preços MiviRio, Produto Não Alterado: " & MyDr.Item("estoque_codigo")), (App_Path() & "Pedidositelog.dat"))
+                        MeuLog.log(Now() & " - " & "Atualização de Preços MiviRio, Produto Não Alterado: " & MyDr.Item("estoque_codigo"), App_Path() & "Pedidositelog.dat")
                         ProdutosNãoAlterados &= MyDr.Item("estoque_codigo") & vbCrLf
                         EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Alteração de Preços da MiviRio, Produto: " & MyDr.Item("estoque_codigo") & " - " & Err.Description, " ", "", MailPriority.High, "", "")
                         mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da miviRio, Produto: " & MyDr.Item("estoque_codigo") & ". " & Err.Description & vbCrLf
-                        MeuLog.log((Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da miviRio, Produto: " & MyDr.Item("estoque_codigo") & ". " & Err.Description), (App_Path() & "Pedidositelog.dat"))
+                        MeuLog.log(Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da miviRio, Produto: " & MyDr.Item("estoque_codigo") & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
                     End Try
 
                     ' Counts every row read, accepted or not. x counts only accepted ones, so the
@@ -96,7 +96,7 @@ Partial Public Class PedidoSiteServer
                 ws_CódErr = " "
                 EnviarEmail(ws_CódErr, "Mivirio - Ocorreram Erros Durante Alteração de Preços da loja: " & Cliente & ", do Produto: " & ws_CódigoAlterado & " - " & Err.Description, " ", "", MailPriority.High, "", "")
                 mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da loja: " & Cliente & ", do Produto: " & ws_CódigoAlterado & ". " & Err.Description & vbCrLf
-                MeuLog.log((Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da loja: " & Cliente & ", do Produto: " & ws_CódigoAlterado & ". " & Err.Description), (App_Path() & "Pedidositelog.dat"))
+                MeuLog.log(Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da loja: " & Cliente & ", do Produto: " & ws_CódigoAlterado & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
             Finally
                 ' Reports counts and times even after a failure, so a partial run still shows how
                 ' far it got.
@@ -105,9 +105,9 @@ Partial Public Class PedidoSiteServer
                 mensagens.Text = mensagens.Text & Now() & " - " & "Atualização de Preços, Último Produto Alterado: " & ws_CódigoAlterado & vbCrLf
                 mensagens.Text = mensagens.Text & Now() & " - " & "Atualização de Preços, Inicio: " & ws_PreçoInicio & " - Término: " & Now() & vbCrLf
 
-                MeuLog.log((Now() & " - " & "Atualização de Preços Para: " & Fu_le_Meuini("Geral", "Precos", 20) & " , Registros Lidos: " & Registros & ", Registros Alterados: " & x), (App_Path() & "Pedidositelog.dat"))
-                MeuLog.log((Now() & " - " & "Atualização de Preços, Último Produto Alterado: " & ws_CódigoAlterado), (App_Path() & "Pedidositelog.dat"))
-                MeuLog.log((Now() & " - " & "Atualização de Preços, Inicio: " & ws_PreçoInicio & " - Término: " & Now()), (App_Path() & "Pedidositelog.dat"))
+                MeuLog.log(Now() & " - " & "Atualização de Preços Para: " & Fu_le_Meuini("Geral", "Precos", 20) & " , Registros Lidos: " & Registros & ", Registros Alterados: " & x, App_Path() & "Pedidositelog.dat")
+                MeuLog.log(Now() & " - " & "Atualização de Preços, Último Produto Alterado: " & ws_CódigoAlterado, App_Path() & "Pedidositelog.dat")
+                MeuLog.log(Now() & " - " & "Atualização de Preços, Inicio: " & ws_PreçoInicio & " - Término: " & Now(), App_Path() & "Pedidositelog.dat")
             End Try
 
             Cursor.Current = Cursors.Default
@@ -115,7 +115,7 @@ Partial Public Class PedidoSiteServer
         Catch ex As Exception
             EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Alteração de Preços, Operação Não Efetuada: " & Err.Description, " ", "", MailPriority.High, "", "")
             mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços, Operação Não Efetuada: " & Err.Description & vbCrLf
-            MeuLog.log((Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços, Operação Não Efetuada: " & Err.Description), (App_Path() & "Pedidositelog.dat"))
+            MeuLog.log(Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços, Operação Não Efetuada: " & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
             If ConexaoGarmevio.State = ConnectionState.Open Then ConexaoGarmevio.Close()
         End Try
@@ -175,7 +175,7 @@ Partial Public Class PedidoSiteServer
                         cmd.ExecuteNonQuery()
                     Catch eg As Exception
                         mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque do Produto: " & Trim(MyDr.Item("estoque_codigo")) & ". " & Err.Description & vbCrLf
-                        MeuLog.log((Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque do Produto: " & Trim(MyDr.Item("estoque_codigo")) & ". " & Err.Description), (App_Path() & "Pedidositelog.dat"))
+                        MeuLog.log(Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque do Produto: " & Trim(MyDr.Item("estoque_codigo")) & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
                     Finally
 
                     End Try
@@ -188,13 +188,13 @@ Partial Public Class PedidoSiteServer
             Catch ex As Exception
                 EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Gravação do Estoque do Produto: " & Produto & " - " & Err.Description, " ", "", MailPriority.High, "", "")
                 mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque do Produto: " & Produto & ". " & Err.Description & vbCrLf
-                MeuLog.log((Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque do Produto: " & Produto & ". " & Err.Description), (App_Path() & "Pedidositelog.dat"))
+                MeuLog.log(Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque do Produto: " & Produto & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
             Finally
                 ws_PreçoTérmino = FormatDateTime(Today.Date, DateFormat.GeneralDate)
                 ' Sent from the Finally, so the count arrives even when the run stopped early.
                 EnviarEmail(" ", "Mivirio - Gravação de Estoque, Foram Lidos " & Lidos & " ", " ", "", MailPriority.High, "", "")
                 mensagens.Text = mensagens.Text & Now() & " - " & "Gravação de Estoque, Inicio: " & ws_PreçoInicio & " - Término: " & Now() & vbCrLf
-                MeuLog.log((Now() & " - " & "Gravação de Estoque, Inicio: " & ws_PreçoInicio & " - Término: " & Now()), (App_Path() & "Pedidositelog.dat"))
+                MeuLog.log(Now() & " - " & "Gravação de Estoque, Inicio: " & ws_PreçoInicio & " - Término: " & Now(), App_Path() & "Pedidositelog.dat")
             End Try
 
             Cursor.Current = Cursors.Default
@@ -202,7 +202,7 @@ Partial Public Class PedidoSiteServer
         Catch ex As Exception
             EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Gravação de estoque, Operação Não Efetuada: " & Err.Description, " ", "", MailPriority.High, "", "")
             mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque, Operação Não Efetuada: " & Err.Description & vbCrLf
-            MeuLog.log((Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque, Operação Não Efetuada: " & Err.Description), (App_Path() & "Pedidositelog.dat"))
+            MeuLog.log(Now() & " - *** " & "Ocorreram Erros Durante Gravação do Estoque, Operação Não Efetuada: " & Err.Description, App_Path() & "Pedidositelog.dat")
         Finally
             If ConexaoGarmevio.State = ConnectionState.Open Then ConexaoGarmevio.Close()
             If ConexaoEstoque.State = ConnectionState.Open Then ConexaoEstoque.Close()
