@@ -170,7 +170,6 @@ Partial Public Class PedidoSiteServer
         ConexaoIbge.Close()
 
 
-        Me.Reg.Text = ws_ContaRegistros
         ws_ContaRegistros = ws_ContaRegistros + 1
         Me.Reg.Text = ws_ContaRegistros
 

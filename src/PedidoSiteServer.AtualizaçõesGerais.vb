@@ -18,10 +18,9 @@ Partial Public Class PedidoSiteServer
     ''' </summary>
     Private Sub ATualizarPreçosNoSiteGeral(ByVal Codpro As String, ByVal Preço As Decimal)
         Dim Tot As Double
-        Dim Totacertar As Double
 
         'PREÇO
-        Dim Pr As String = "Produtos Não Alterados Para Data: " & Today & vbCrLf
+        Dim ProdutosNãoAlterados As String = "Produtos Não Alterados Para Data: " & Today & vbCrLf
 
         Try
             ConexaoGarmevio = New OleDbConnection(connectionStringGarmevio)
@@ -38,10 +37,8 @@ Partial Public Class PedidoSiteServer
                 ' updates.
                 MyDr = cmd.ExecuteReader(System.Data.CommandBehavior.CloseConnection)
                 Tot = 0
-                Totacertar = 0
                 Registros = 0
                 ws_PreçoInicio = Now
-                Tot = 0
                 Do While MyDr.Read
                     Tot = Tot + 1
                 Loop
@@ -71,7 +68,7 @@ Partial Public Class PedidoSiteServer
                     ' read.
                     If Not OctopusServer.setPrice(BLL.PedidoSite.WebserviceToken, MyDr!estoque_codigo, MyDr!estoque_promocao, 1) Then
                         ' * prevenção * 
-                        Pr = Pr & MyDr!estoque_codigo & vbCrLf
+                        ProdutosNãoAlterados = ProdutosNãoAlterados & MyDr!estoque_codigo & vbCrLf
                     Else
                         ' This holds the last confirmed code. The error messages below report this
                         ' code, not necessarily the product being processed when the error
@@ -94,7 +91,7 @@ Partial Public Class PedidoSiteServer
                 ws_PreçoTérmino = FormatDateTime(Today.Date, DateFormat.GeneralDate)
                 EnviarEmail(" ", "Mivirio - Atualização de Preços Geral, Foram Lidos " & Registros & ", Sendo: " & _
                            Tot & " Confirmados.", " ", "", System.Net.Mail.MailPriority.High, "", "")
-                EnviarEmail(" ", "Mivirio - Atualização de Preços Geral, Produtos Não Alterados: ", Pr, "", System.Net.Mail.MailPriority.High, "", "")
+                EnviarEmail(" ", "Mivirio - Atualização de Preços Geral, Produtos Não Alterados: ", ProdutosNãoAlterados, "", System.Net.Mail.MailPriority.High, "", "")
                 mensagens.Text = mensagens.Text & Now & " - Atualização de Preços Geral, Registros Lidos: " & Registros & ", Registros Alterados: " & Tot & vbCrLf
                 mensagens.Text = mensagens.Text & Now & " - Atualização de Preços, Último Produto Alterado: " & ws_CódigoAlterado & vbCrLf
                 mensagens.Text = mensagens.Text & Now & " - Atualização de Preços, Inicio: " & ws_PreçoInicio & " - Término: " & Now() & vbCrLf

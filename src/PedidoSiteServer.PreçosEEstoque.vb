@@ -50,10 +50,7 @@ Partial Public Class PedidoSiteServer
                 cmd.CommandTimeout = 0
                 MyDr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 
-                Dim ws_PreçoSite As Double
-
                 x = 0
-                ws_PreçoSite = 0
                 Registros = 0
                 Cursor.Current = Cursors.WaitCursor
 
@@ -92,9 +89,7 @@ Partial Public Class PedidoSiteServer
             Catch et As Exception
                 ' Reached when the query or a Read fails. Cliente is still empty if no row had
                 ' been read yet.
-                Dim ws_CódErr As String
-                ws_CódErr = " "
-                EnviarEmail(ws_CódErr, "Mivirio - Ocorreram Erros Durante Alteração de Preços da loja: " & Cliente & ", do Produto: " & ws_CódigoAlterado & " - " & Err.Description, " ", "", MailPriority.High, "", "")
+                EnviarEmail(" ", "Mivirio - Ocorreram Erros Durante Alteração de Preços da loja: " & Cliente & ", do Produto: " & ws_CódigoAlterado & " - " & Err.Description, " ", "", MailPriority.High, "", "")
                 mensagens.Text = mensagens.Text & Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da loja: " & Cliente & ", do Produto: " & ws_CódigoAlterado & ". " & Err.Description & vbCrLf
                 MeuLog.log(Now() & " - *** " & "Ocorreram Erros Durante Alteração de Preços da loja: " & Cliente & ", do Produto: " & ws_CódigoAlterado & ". " & Err.Description, App_Path() & "Pedidositelog.dat")
             Finally
